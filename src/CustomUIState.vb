@@ -7,8 +7,8 @@ Imports System.Runtime.InteropServices
 Imports ESClient10.ResourceExternal
 Friend Class CustomUIState
     Private Shared m_oBookState As BookState
-    Private Shared m_hMenu As Dictionary(Of String, XmlElement)
-    Private Shared m_oXml As XmlDocument
+    Private Shared m_hMenu As New Dictionary(Of String, XmlElement)
+    Private Shared m_oXml As New XmlDocument
 
     Private Shared m_oRoot As XmlElement
     Const casePrefix As String = "Case_" '案件菜单的id
@@ -98,7 +98,7 @@ Friend Class CustomUIState
         If Not String.IsNullOrEmpty(strLists) AndAlso strLists.Length > 0 AndAlso strLists <> "," Then
             ' The expected form is shortcut names split by ",", then ",,", then class names split
             ' by ";". For example, "A,B,,x;y" gives a count of 2, and the first child gets title
-            ' A, className x and parameter "1".
+            ' A, stid x and parameter "1".
             Dim lst() As String = Split(strLists, ",,")
             ' Non-empty input must contain ",," and at least as many class names as shortcut
             ' names.
@@ -124,7 +124,8 @@ Friend Class CustomUIState
                 rtId = "1"
             End If
             With menuNode
-                .SetAttribute("className", rt)
+                .SetAttribute("stid", rt)
+                .SetAttribute("obj_id", sh)
                 .SetAttribute("title", sh)
                 .SetAttribute("dynamicPanelPara", rtId)
             End With
@@ -184,7 +185,7 @@ Friend Class CustomUIState
     ''' <param name="onAction"></param>
     ''' <remarks></remarks>
     Private Shared Sub createRecent(ByVal menuId As CESEnum_TopMenu, ByVal prefix As String, ByVal strLists As String, ByVal onAction As String)
-        Dim parentNode As XmlElement = getNode(menuPrefix & menuId)
+        Dim parentNode As XmlElement = getNode(topPrefix & menuId)
         Dim itemCount As Integer = 2
         If menuId = CESEnum_TopMenu.Reports Then
             itemCount = 3
@@ -225,7 +226,7 @@ Friend Class CustomUIState
                     ' Each full name needs at least four characters, and there must be a full name
                     ' for every name, or Substring and the index throw.
                     .SetAttribute("label", lstFullName(i).Substring(0, 4))
-                    .SetAttribute("tag", tmpName)
+                    .SetAttribute("obj_id", tmpName)
                     .SetAttribute("onAction", onAction)
                     ' Only the first recent item gets an image callback.
                     If (i = 0) Then .SetAttribute("getImage", "loadImage")

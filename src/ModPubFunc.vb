@@ -65,7 +65,7 @@ Module ModPubFunc
         Dim s As Integer
         Dim bTmp As String
         If fmt = 1 Then
-            bTmp = Format(CStr(Year(b)) & "年" & CStr(Month(b)) & "月" & CStr(Day(b)), "00:00:00")
+            bTmp = Format(CStr(Year(b)) & "年" & CStr(Month(b)) & "月" & CStr(DateAndTime.Day(b)), "00:00:00")
         Else
             bTmp = Format(b, "yyyy-mm-dd")
         End If
