@@ -26,6 +26,12 @@ Public MustInherit Class HostTest
         Return m_oOut.ToString.Substring(start)
     End Function
 
+    Protected ReadOnly Property Output As String
+        Get
+            Return m_oOut.ToString
+        End Get
+    End Property
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
             Host.Unload()

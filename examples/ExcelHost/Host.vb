@@ -181,6 +181,12 @@ Public Class Host
 
     Public Sub Click(ByVal id As String)
         Dim e As Xml.XmlElement = UIXml.SelectSingleNode("//*[@id='" & id & "']")
+        For Each menu As Xml.XmlElement In UIXml.SelectNodes("//*[@getContent]")
+            If e IsNot Nothing Then Exit For
+            Dim content As New Xml.XmlDocument
+            content.LoadXml(Callback(menu, "getContent", New RibbonControl(menu.GetAttribute("id"))))
+            e = content.SelectSingleNode("//*[@id='" & id & "']")
+        Next
         Dim onAction As String = e.GetAttribute("onAction")
         Dim ctl As New RibbonControl(id)
         If onAction = "onClickPaste" Then
