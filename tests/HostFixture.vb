@@ -26,6 +26,23 @@ Public MustInherit Class HostTest
         Return m_oOut.ToString.Substring(start)
     End Function
 
+    Protected Const ConnState As String = "../../../../examples/ExcelHost/connstate.json"
+
+    ''' <summary>
+    ''' A field of one of the add-in's own modules, such as modAddin.g_bIsWps.
+    ''' </summary>
+    Protected Shared Function AddInField(ByVal typeName As String, ByVal name As String) As Reflection.FieldInfo
+        Return GetType(ESClient10.Connect).Assembly.GetType("ESClient10." & typeName).GetField(name, Reflection.BindingFlags.Static Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
+    End Function
+
+    ''' <summary>
+    ''' Logs in with the sample connection state, where /tmp/escase/case1.xlsx is a case book, and
+    ''' makes that book active.
+    ''' </summary>
+    Protected Function LoginOnCaseBook(Optional ByVal json As String = ConnState) As String
+        Return Run("login " & json, "newbook", "saveas /tmp/escase/case1.xlsx", "newbook", "book case1.xlsx")
+    End Function
+
     Protected ReadOnly Property Output As String
         Get
             Return m_oOut.ToString

@@ -1,8 +1,6 @@
 Public Class LoginTests
     Inherits HostTest
 
-    Private Const ConnState As String = "../../../../examples/ExcelHost/connstate.json"
-
     <Fact>
     Public Sub LoginCallbackSetsUpTheClientAndLogoutUndoesIt()
         Assert.True(Host.AddIn.login("srv", 8080, "CaseDb", "alice", "pw"))

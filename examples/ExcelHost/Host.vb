@@ -127,7 +127,7 @@ Public Class Host
             Case "merge" : Rng(a(0)).Merge()
             Case "select" : Rng(a(0)).Select()
             Case "dblclick" : Console.WriteLine("=> Cancel " & Xl.DoubleClick(Rng(a(0))))
-            Case "link" : Xl.ActiveSheet.Hyperlinks.Add(Rng(a(0)), a(1), If(a.Count > 2, a(2), ""))
+            Case "link" : Xl.ActiveSheet.Hyperlinks.Add(Rng(a(0)), Arg(a(1)), If(a.Count > 2, Arg(a(2)), ""))
             Case "follow" : Xl.FollowHyperlink(Rng(a(0)).Hyperlinks(1))
             Case "chart"
                 Dim r As Excel.Range = Rng(a(0))
