@@ -56,8 +56,10 @@ Public Class Host
             Console.WriteLine("dialog: [" & f.Text & "] " & String.Join(" | ", texts))
             Dim shots As String = Environment.GetEnvironmentVariable("EXCELHOST_SHOTS")
             If Not String.IsNullOrEmpty(shots) Then
-                Using bmp As New Drawing.Bitmap(f.Width, f.Height)
-                    f.DrawToBitmap(bmp, New Drawing.Rectangle(0, 0, f.Width, f.Height))
+                f.Refresh()
+                Application.DoEvents()
+                Using bmp As New Drawing.Bitmap(f.Width, f.Height), g As Drawing.Graphics = Drawing.Graphics.FromImage(bmp)
+                    g.CopyFromScreen(f.Location, Drawing.Point.Empty, f.Size)
                     bmp.Save(IO.Path.Combine(shots, "dialog" & Now.Ticks & ".png"))
                 End Using
             End If
