@@ -12,7 +12,7 @@ Public Class DialogTests
     Public Sub ConnectionClosedErrorsShowTheMessageOthersTheErrorDialog()
         Assert.True(ESClient10.ErrorControl.EchoError(0, 5, "boom", "src"))
         Assert.Contains("dialog: [src] 5 | boom", Output)
-        Assert.False(ESClient10.ErrorControl.EchoError(0, &H80040000 + 40208, "x", "src"))
+        Assert.False(ESClient10.ErrorControl.EchoError(Host.Xl.Hwnd, &H80040000 + 40208, "x", "src"))
         Assert.False(ESClient10.ErrorControl.EchoError(0, 7, "failed: The connection to the server has been closed.", "src"))
         Assert.Equal(2, Output.Split(ControlChars.Lf).Count(Function(l) l.StartsWith("dialog: [] The connection to the server has been closed.")))
         Assert.True(ESClient10.ErrorControl.EchoError(0, &H80040000 + 5, "y", "src"))

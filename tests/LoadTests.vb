@@ -47,6 +47,9 @@ Public Class LoadTests
             connect.OnConnection(xl, Extensibility.ext_ConnectMode.ext_cm_Startup, self, Nothing)
             connect.OnStartupComplete(Nothing)
             Assert.Equal(c.added, xl.Workbooks.Count)
+            CObj(connect).outerLogin(New ExcelHost.Host.Loader With {.ConnState = IO.File.ReadAllText(ConnState)})
+            Assert.Equal(0, xl.Workbooks.Count)
+            CObj(connect).GetXlOperator().logout()
             connect.OnBeginShutdown(Nothing)
             connect.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, Nothing)
         Next

@@ -12,6 +12,7 @@ Public Class RibbonTests
         Assert.Equal("Workbench", Cb("getLabel", "Menu_4"))
         Assert.Equal("", Cb("getLabel", "MenuStyle"))
         Assert.Equal("##", Cb("getLabelRibbonX", "MenuStyle"))
+        Run("op logout")
         Assert.False(Cb("getTabVisible", "MyGroupWork"))
         Assert.True(Cb("getShtVisible", "ShtCut1"))
         Assert.Equal("Shortcut", Cb("getShtLabel", "ShtCut1"))

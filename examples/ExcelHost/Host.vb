@@ -12,6 +12,7 @@ Public Class Host
     Public UIXml As New Xml.XmlDocument
     Public ComAddIn As COMAddIn
     Private WithEvents m_oTimer As New Timer With {.Interval = 200}
+    Private ReadOnly m_oWindow As New Form With {.Text = "Excel"}
 
     ''' <summary>
     ''' The loader object the client program hands to outerLogin.
@@ -21,7 +22,7 @@ Public Class Host
     End Class
 
     Public Sub Load(Optional ByVal version As String = "16.0")
-        Xl = New Excel.Application With {.Version = version}
+        Xl = New Excel.Application With {.Version = version, .Hwnd = CInt(m_oWindow.Handle)}
         ComAddIn = New COMAddIn With {.ProgId = "ESClient10.EsExcelAddIn", .Description = "ESClient10 add-in", .Connect = True}
         Xl.COMAddIns.Add(ComAddIn)
         Dim connect As Extensibility.IDTExtensibility2 = CreateObject(ComAddIn.ProgId)

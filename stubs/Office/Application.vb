@@ -36,7 +36,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public Property Visible As Boolean = True
         ''' <summary>False while a cell is being edited.</summary>
         Public Property Ready As Boolean = True
-        Public ReadOnly Property Hwnd As Integer = &H20A0C
+        Public Property Hwnd As Integer = &H20A0C
         Public Property DisplayAlerts As Boolean = True
         Public Property ScreenUpdating As Boolean = True
         Public Property DisplayStatusBar As Boolean = True
