@@ -204,7 +204,7 @@ ErrHand:
             End If
         Loop
 
-        ret = Mid(s, iNewP, lp - iNewP - 1)
+        ret = Mid(s, iNewP, lp - iNewP - IIf(k, 1, 0))
         ' sMise2 is "" when the scan ran off the end of s without finding a delimiter.
         If lp - 1 > j Then
             sMise2 = ""

@@ -316,7 +316,7 @@ errProc:
         On Error GoTo errProc
         If oTs Is Nothing Then
         Else
-            tpNode = oTs.SelectSingleNode("/Workbook/Sheet[@id=" & sheetId & "]/r[@i=" & r1 & "" & r1 & "]/fld[@Sc<=" & c1 & " and @Ec>=" & c1 & "]")
+            tpNode = oTs.SelectSingleNode("/Workbook/Sheet[@id=" & sheetId & "]/r[@i=" & r1 & "]/fld[@Sc<=" & c1 & " and @Ec>=" & c1 & "]")
             If tpNode Is Nothing Then GoTo TheEnd
             ' fldId is set before the style is read, so a failed style read can return False with
             ' fldId already filled.
@@ -346,12 +346,12 @@ errProc:
     End Function
 
     Private Enum Enum_ChartGroupType
-        AreaGroups = 1
-        BarGroups = 2
-        ColumnGroups = 3
-        DoughnutGroups = 4
-        LineGroups = 5
-        PieGroups = 6
+        ETCGT_AreaGroups = 1
+        ETCGT_BarGroups = 2
+        ETCGT_ColumnGroups = 3
+        ETCGT_DoughnutGroups = 4
+        ETCGT_LineGroups = 5
+        ETCGT_PieGroups = 6
     End Enum
 
 End Module

@@ -6,7 +6,6 @@ Imports Microsoft.Office.Interop
 Partial Module modGetWebContent
     'for xml need
 
-    Private Const cstAttFontSize As Integer = 10
 
 
     '---------------------------------------------------------
@@ -287,7 +286,7 @@ ErrHandler:
 
         'Get CSS for cell
 
-        cssSubNode = cssNode.SelectSingleNode("//CellCSS[@style='" & style & "']")
+        cssSubNode = cssNode.SelectSingleNode("//CellCSS[@ATTID2N8455='" & style & "']")
 
         If cssSubNode Is Nothing Then
             ' The count includes the CellFonts and first CellCSS children added above, so new ids
@@ -411,7 +410,7 @@ ErrHandler:
 
         If cFont <> New String("_"c, 4) Then
             'Output css node for font
-            oFontNode = oFontsNode.SelectSingleNode("//CellFont[@cssFont='" & cFont & "']")
+            oFontNode = oFontsNode.SelectSingleNode("//CellFont[@ATTID6N8455='" & cFont & "']")
             If oFontNode Is Nothing Then
                 'Add css node to fonts node
                 'set font node number as id

@@ -4,8 +4,7 @@ Imports Microsoft.Office.Interop.Excel
 
 Imports ESCore10.Utility
 
-Module modGetWebContent
-    Private moXML As XmlDocument
+Partial Module modGetWebContent
 
 
     ''' <summary>

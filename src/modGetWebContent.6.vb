@@ -68,15 +68,15 @@ Partial Module modGetWebContent
         End If
         ' A trailing decimal separator is dropped, so "0." becomes "0" when the separator is ".".
         ' A format made only of the separator is left unchanged.
-        lDecSeparatorLen = Len(Application.International(Excel.XlApplicationInternational.xlDecimalSeparator))
+        lDecSeparatorLen = Len(m_oXl.International(Excel.XlApplicationInternational.xlDecimalSeparator))
         If lDecSeparatorLen > 0 Then
             If Len(sFormat) > lDecSeparatorLen Then
-                If Right(sFormat, lDecSeparatorLen) = Application.International(Excel.XlApplicationInternational.xlDecimalSeparator) Then
+                If Right(sFormat, lDecSeparatorLen) = m_oXl.International(Excel.XlApplicationInternational.xlDecimalSeparator) Then
                     sFormat = Left(sFormat, Len(sFormat) - lDecSeparatorLen)
                 End If
             End If
             If Len(sFormatLocal) > lDecSeparatorLen Then
-                If Right(sFormatLocal, lDecSeparatorLen) = Application.International(Excel.XlApplicationInternational.xlDecimalSeparator) Then
+                If Right(sFormatLocal, lDecSeparatorLen) = m_oXl.International(Excel.XlApplicationInternational.xlDecimalSeparator) Then
                     sFormatLocal = Left(sFormatLocal, Len(sFormatLocal) - lDecSeparatorLen)
                 End If
             End If

@@ -11,7 +11,6 @@ Imports ESClient10_x64
 
 Partial Module modGetWebContent
 
-    Private Const cstAttFontSize As Integer = &HA
 
 #Region "处理Sheet"
     Private Function f_createCellNode(ByVal sheetId As Integer, ByVal c As Excel.Range, ByRef csNode As XmlElement, ByRef cssNode As XmlElement,

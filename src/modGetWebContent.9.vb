@@ -280,7 +280,7 @@ ErrF:
                     ' A run found for the previous row is extended to this row; otherwise a new
                     ' one-row run starts. For example, rows 3, 4 and 7 of equal height give runs 3
                     ' to 4 and 7 to 7.
-                    eRowNode = oChildNode.SelectSingleNode(VB6.XML_PATH.R & CStr(lRow - 1) & VB6.XML_CHR.STR_R_BRAC2)
+                    eRowNode = oChildNode.SelectSingleNode(VB6.XML_PATH.R_Anchor & CStr(lRow - 1) & VB6.XML_CHR.STR_R_BRAC2)
                     If eRowNode IsNot Nothing Then
                         eRowNode.SetAttribute(VB6.XML_ATT.t_r, CStr(lRow))
                     Else
@@ -350,7 +350,7 @@ ErrF:
                 End If
                 '如果“列”节点已经存在，则看它的父节点所在的范围是不是还以继续往下延续
                 If ishowColsAtt = False Then
-                    eColNode = TryCast(oChildNode.SelectSingleNode(VB6.XML_PATH.C & CStr(lColNo - 1) & VB6.XML_CHR.STR_R_BRAC2), Xml.XmlElement)
+                    eColNode = TryCast(oChildNode.SelectSingleNode(VB6.XML_PATH.C_Anchor & CStr(lColNo - 1) & VB6.XML_CHR.STR_R_BRAC2), Xml.XmlElement)
                     If eColNode IsNot Nothing Then
                         eColNode.SetAttribute(VB6.XML_ATT.t_c, CStr(lColNo))
                     Else

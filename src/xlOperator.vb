@@ -219,4 +219,8 @@ Public Class xlOperator
     Public Function GetShapeAttribute(Optional ByVal IsAllSheet As Boolean = False) As String
         Return ExcelAddin.GetShapeAttribute(IsAllSheet, New Hashtable)
     End Function
+
+    Public Function GetWebContent(ByRef xml As String, ByVal sBk As String, ByVal tabs As String, Optional ByVal sPath As String = "", Optional ByRef errMsg As String = "") As Boolean
+        Return modGetWebContent.tmp_createWebContent(xml, sBk, tabs, sPath, errMsg)
+    End Function
 End Class

@@ -255,7 +255,8 @@ Public Class Host
 
     Private Shared Function GetPath(ByVal o As Object, ByVal path As String) As Object
         For Each p As String In path.Split("."c)
-            o = CallByName(o, p, CallType.Get)
+            Dim k As Integer = p.IndexOf("("c)
+            o = If(k < 0, CallByName(o, p, CallType.Get), CallByName(o, p.Substring(0, k), CallType.Get, CInt(p.Substring(k + 1).TrimEnd(")"c))))
         Next
         Return o
     End Function
@@ -263,7 +264,8 @@ Public Class Host
     Private Shared Sub SetPath(ByVal o As Object, ByVal path As String, ByVal value As Object)
         Dim i As Integer = path.LastIndexOf("."c)
         If i >= 0 Then o = GetPath(o, path.Substring(0, i))
-        CallByName(o, path.Substring(i + 1), CallType.Let, value)
+        Dim name As String = path.Substring(i + 1)
+        CallByName(o, name, If(o.GetType.GetMethod(name) Is Nothing, CallType.Let, CallType.Method), value)
     End Sub
 
     Private Shared Function Tokens(ByVal line As String) As List(Of String)

@@ -1,0 +1,36 @@
+''' <summary>
+''' Names and text pieces of the chart series and fonts in the web-content export.
+''' </summary>
+Friend Class clsContent
+    Friend Const cstcSeriesCaption As String = "caption"
+    Friend Const cstcSeriesCategory As String = "category"
+    Friend Const cstcSeriesValues As String = "values"
+    Friend Const cstcSeriesDataLabels As String = "datalabels"
+    Friend Const cstcAttChartSeriesFormula As String = "formula"
+    Friend Const cstcAttChartSeriesCategoryData As String = "categoryData"
+    Friend Const cstcAttSeriesCaptionHasquote As String = "hasquote"
+    Friend Const cstcAttSeriesCaptionString As String = "captionString"
+    Friend Const cstcAttSeriesFirstRow As String = "firstRow"
+    Friend Const cstcAttSeriesCaptionXMinCell As String = "xMinCell"
+    Friend Const cstcAttSeriesCaptionXMaxCell As String = "xMaxCell"
+    Friend Const cstcAttDataLabelsHas_Data_Labels As String = "hasDataLabels"
+    Friend Const cstcAttDataLabelsNumberFormat As String = "numberFormat"
+    Friend Const cstcAttDataLabelsNumberFormatLinked As String = "numberFormatLinked"
+    Friend Const cstcAttDataLabelsNumberFormatLocal As String = "numberFormatLocal"
+    Friend Const cstcAttDataLabelsOrientation As String = "orientation"
+    Friend Const cstcAttDataLabelsPosition As String = "position"
+    Friend Const cstcAttDataLabelsSeparator As String = "separator"
+    Friend Const cstcAttDataLabelsShow_Bubble_Sizes As String = "showBubbleSizes"
+    Friend Const cstcAttDataLabelsShow_Category_Name As String = "showCategoryName"
+    Friend Const cstcAttDataLabelsShow_Legend_Key As String = "showLegendKey"
+    Friend Const cstcAttDataLabelsShow_Percentage As String = "showPercentage"
+    Friend Const cstcAttDataLabelsShow_Series_Name As String = "showSeriesName"
+    Friend Const cstcAttDataLabelsShow_Value As String = "showValue"
+    Friend Const cstcPt As String = "pt"
+    Friend Const cstcDefaultForeColor As String = "#000000"
+    Friend Const cstcBold As String = "font-weight:bold"
+    Friend Const cstcItalic As String = "italic"
+    Friend Const cstcUnderLine As String = "underline"
+    Friend Const cstcColon As String = ":"
+    Friend Const cstcEOL As String = vbCrLf
+End Class
