@@ -49,6 +49,9 @@ Public Class ClientCallTests
     Public Sub FieldAddressNeedsASheetAndNamesAnotherSheet()
         LoginOnCaseBook()
         Dim address As String = ""
+        Assert.False(Host.AddIn.GetFieldAddress("Amount", address))
+        Assert.False(Host.AddIn.checkUserLogin("localhost", 8080, "CaseDb", "alice"))
+        LoginOnCaseBook()
         Run("sheet Data")
         Assert.True(Host.AddIn.GetFieldAddress("Amount", address))
         Assert.Equal("Sheet1!$B$3", address)

@@ -32,6 +32,8 @@ Public Class LoginTests
         Run("op logout", "login " & remote)
         Assert.False(Host.AddIn.checkUserLogin("elsewhere", 8080, "casedb", "ALICE"))
         Assert.True(Host.AddIn.checkUserLogin("LOCALHOST", 8080, "casedb", "ALICE"))
+        Host.Unload()
+        Assert.Contains("client: CloseExcel()", Output)
     End Sub
 
     <Fact>
