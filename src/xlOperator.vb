@@ -50,11 +50,8 @@ Public Class xlOperator
             oBtn.Delete()
         Next
         m_oMenuButtons.Clear()
-        CustomUIState.SetBookProp(CESEnum_BookType.BkNone, True, False, False)
         CustomUIState.Security = False
-        ExcelAddin.dealExlMenu()
-        ExcelAddin.DealHotKey_CtrlV(True)
-        ExcelAddin.DealHotKey_AltF11()
+        SetBookProp(CESEnum_BookType.BkNone, True, False, False)
     End Sub
 
     Private Sub MenuButton_Click(ByVal Ctrl As Microsoft.Office.Core.CommandBarButton, ByRef CancelDefault As Boolean)
