@@ -20,7 +20,7 @@ Friend Class ESF_CustomFunction
         Dim uomMnyFw As Integer '大写金额长度
         Dim I As Integer
         Dim uomFw As Integer
-        Dim rtnMny As Integer
+        Dim rtnMny As Long
         Dim lngW As Integer
         Dim rtnsmp As Integer
         Dim numC As Integer

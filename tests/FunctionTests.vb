@@ -17,4 +17,9 @@ Public Class FunctionTests
         Assert.Equal("x-1", Host.AddIn.ESF_pinyin("x-1", -3))
         Assert.Equal("", Host.AddIn.ESF_pinyin("  "))
     End Sub
+
+    <Fact>
+    Public Sub MnyToCapTakesThirteenDigits()
+        Assert.DoesNotContain("dialog:", Run("call ESF_mnyToCap 3000000000", "call ESF_mnyToCap 9999999999999.99"))
+    End Sub
 End Class
