@@ -1166,7 +1166,7 @@ Friend Class ConnectBase
     ''' after the close has happened.
     ''' </summary>
     Private Sub closeBook(ByVal fileName As String, Optional ByVal noSave As Boolean = True, Optional ByRef closed As Boolean = False)
-        m_oOperator.CloseBook(noSave, closed, "")
+        m_oOperator.CloseBook(noSave, closed, fileName)
         Try
             m_ClientEvent.AfterClose(fileName)
         Catch exp As COMException

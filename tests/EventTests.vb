@@ -39,6 +39,14 @@ Public Class EventTests
     End Sub
 
     <Fact>
+    Public Sub ACaseBookClosedFromBehindIsTheOneClosed()
+        LoginOnCaseBook()
+        Assert.Contains("client: AfterClose(/tmp/escase/case1.xlsx)", Run("book Book2", "type A1 ""plain""", "close case1.xlsx"))
+        Assert.Equal(1, Host.Xl.Workbooks.Count)
+        Assert.Equal("Book2", Host.Xl.ActiveWorkbook.Name)
+    End Sub
+
+    <Fact>
     Public Sub PrintOfACaseBookNeedsThePrintItem()
         LoginOnCaseBook()
         Assert.Contains("client: AfterPrint()", Run("print"))
