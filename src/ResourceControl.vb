@@ -74,7 +74,7 @@ Friend Class ResourceControl
         Dim str As String, ctl_v As Control
         str = ""
 
-        If Not ctl.Icon Is Nothing Then
+        If Not ctl.GetType().GetProperty("Icon") Is Nothing AndAlso Not ctl.Icon Is Nothing Then
             str = LoadResString(ctl.Icon.ToString())
         End If
 

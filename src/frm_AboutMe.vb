@@ -27,10 +27,7 @@ Public Class frm_AboutMe
         CancelButton = btnCancel
         AddHandler txtPort.KeyPress, AddressOf Number_KeyPress
         AddHandler txtLocalPort.KeyPress, AddressOf Number_KeyPress
-        Try
-            ResourceControl.LoadResStrings(Me)
-        Catch ex As Exception
-        End Try
+        ResourceControl.LoadResStrings(Me)
     End Sub
 
     Friend Sub Number_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
