@@ -16,7 +16,7 @@ Partial Module modGetWebContent
 
         p = InStr(sheetName, Chr(39))
         ' A quoted sheet name drops everything up to the first quote and the final character.
-        If p > 1 Then
+        If p > 0 Then
             sheetName = Mid(sheetName, p + 1)
             sheetName = Left(sheetName, Len(sheetName) - 1)
         End If

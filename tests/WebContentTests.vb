@@ -84,6 +84,15 @@ Public Class WebContentTests
     End Sub
 
     <Fact>
+    Public Sub ChartOnAQuotedSheetNameKeepsItsRanges()
+        Run("newbook", "prop A1 Worksheet.Name ""My Data""", "type A2 ""Pens""", "type B1 ""Sum""", "chart A1:B3")
+        Dim series As XmlNode = WebContent(bk:="<Workbook><Sheet name='My Data' current='1'/></Workbook>").SelectSingleNode("//Charts/chart/series/oneseries")
+        Assert.DoesNotContain("dialog:", Output)
+        Assert.Equal("$A$2:$A$3", series.SelectSingleNode("category/item/@spec").Value)
+        Assert.Equal("$B$2:$B$3", series.SelectSingleNode("values/item/@spec").Value)
+    End Sub
+
+    <Fact>
     Public Sub UsedRangeIsWidenedToA1()
         Dim ws As Excel.Worksheet = NewBook()
         ws.Range("C3:D4").Value = "x"
