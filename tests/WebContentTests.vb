@@ -93,6 +93,12 @@ Public Class WebContentTests
     End Sub
 
     <Fact>
+    Public Sub ShapeAttributesListThePicturesOfEverySheet()
+        Dim out As String = Run("newbook", "picture B2 /tmp/webcontent.png", "sheet Other", "picture C3 /tmp/webcontent.png", "op GetShapeAttribute True")
+        Assert.Equal(2, out.Split({"<shape "}, StringSplitOptions.None).Length - 1)
+    End Sub
+
+    <Fact>
     Public Sub UsedRangeIsWidenedToA1()
         Dim ws As Excel.Worksheet = NewBook()
         ws.Range("C3:D4").Value = "x"

@@ -16,7 +16,7 @@ Namespace Microsoft.Office.Interop.Excel
         Friend ReadOnly HiddenRows As New HashSet(Of Integer), HiddenCols As New HashSet(Of Integer)
         Friend ReadOnly ShapeList As New List(Of Shape)
         Friend Sel As Range, Act As Range
-        Private lastShapeId As Integer = 1024
+        Private lastShapeId As Integer
 
         Public Property Name As String
         Public Property Visible As XlSheetVisibility = XlSheetVisibility.xlSheetVisible
@@ -26,6 +26,7 @@ Namespace Microsoft.Office.Interop.Excel
         Friend Sub New(book As Workbook, name As String)
             Me.Book = book
             Me.Name = name
+            lastShapeId = 1024 * book.SheetCount
             Sel = New Range(Me, 1, 1, 1, 1)
             Act = Sel
         End Sub
@@ -236,11 +237,11 @@ Namespace Microsoft.Office.Interop.Excel
             Return c
         End Function
 
-        ''' <summary>Shape ids run from 1025 on each sheet; the name counts with them: "Picture 1", "Chart 2"...</summary>
+        ''' <summary>Shape ids run in a block of 1024 of each sheet's own (from 1025 on the first sheet made, 2049 on the second...); the name counts with them: "Picture 1", "Chart 2"...</summary>
         Friend Function AddShape(s As Shape, prefix As String) As Shape
             lastShapeId += 1
             s.ShapeId = lastShapeId
-            s.Name = prefix & " " & (lastShapeId - 1024)
+            s.Name = prefix & " " & (lastShapeId Mod 1024)
             ShapeList.Add(s)
             Touch()
             Return s
