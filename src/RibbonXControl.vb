@@ -1,6 +1,6 @@
 Imports Microsoft.Office.Core
 ''' <summary>
-''' Holds the ribbon passed to setRibbonX, which must be called before any invalidate method.
+''' Holds the ribbon passed to setRibbonX. Until then, and without a ribbon, nothing is invalidated.
 ''' </summary>
 Class RibbonXControl
     Private Shared myRibbonUI As IRibbonUI
@@ -27,6 +27,7 @@ Class RibbonXControl
     End Sub
 
     Friend Shared Sub InvalidateControl(ByVal ControlID As String)
+        If myRibbonUI Is Nothing Then Exit Sub
         ' Before Excel 2010, or with an empty id, the whole ribbon is invalidated.
         If g_bEqualOrGreaterExcel2010 AndAlso Not String.IsNullOrEmpty(ControlID) Then
             Dim node As System.Xml.XmlElement = CustomUIState.getNode(ControlID)
@@ -42,6 +43,7 @@ Class RibbonXControl
 
     End Sub
     Friend Shared Sub InvalidateControl(ByVal Node As System.Xml.XmlElement)
+        If myRibbonUI Is Nothing Then Exit Sub
 
         If g_bEqualOrGreaterExcel2010 Then
             ' The element's id attribute is the control id. An element without one yields an empty

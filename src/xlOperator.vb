@@ -25,6 +25,7 @@ Public Class xlOperator
     ''' ButtonClick with the item's id.
     ''' </summary>
     Public Sub initMenu()
+        SetBookProp(CESEnum_BookType.BkNone, True, False, False)
         Dim oMenu As System.Xml.XmlElement = CustomUIState.getNode("CellMenu")
         If oMenu Is Nothing Then Exit Sub
         Try
@@ -63,6 +64,7 @@ Public Class xlOperator
     ''' </summary>
     Public Sub logout()
         LoginMenuStateChanged(False, False, False, False, "", "", "")
+        SetBookProp(CESEnum_BookType.BkNone, True, False, False)
         InvalidateAll()
         RaiseEvent afterLogout()
     End Sub
@@ -144,6 +146,8 @@ Public Class xlOperator
         CustomUIState.SetBookProp(bk, paste, pasteVOnly, tmpPropLockFormula)
         CustomMenu.Invalidate()
         CustomMenu.DealExlMenuPaste()
+        CustomMenu.dealExlMenu()
+        CustomMenu.InvalidateControl("MyGroupWork")
         ExcelAddin.dealExlMenu()
         ExcelAddin.DealHotKey_CtrlV(Not CustomUIState.PasteVOnly)
         ExcelAddin.DealHotKey_AltF11()
@@ -164,8 +168,7 @@ Public Class xlOperator
     End Sub
 
     Public Sub InvalidateAll()
-        CustomMenu.Invalidate()
-        CustomMenu.dealExlMenu()
+        RibbonXControl.InvalidateControl("")
     End Sub
 
     ''' <summary>

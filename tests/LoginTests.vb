@@ -20,6 +20,16 @@ Public Class LoginTests
     End Sub
 
     <Fact>
+    Public Sub LogoutGivesExcelBackItsMenusAndKeys()
+        Dim keys As New Dictionary(Of String, String)(Host.Xl.KeyMap)
+        LoginOnCaseBook()
+        Assert.True(Host.Xl.CommandBars.DisableCustomize)
+        Run("op logout")
+        Assert.False(Host.Xl.CommandBars.DisableCustomize)
+        Assert.Equal(keys, Host.Xl.KeyMap)
+    End Sub
+
+    <Fact>
     Public Sub CheckUserLoginSkipsTheServerOnlyForLocalHost()
         Assert.False(Host.AddIn.checkUserLogin("localhost", 8080, "CaseDb", "alice"))
         Run("login " & ConnState)
@@ -51,5 +61,23 @@ Public Class LoginTests
         Finally
             IO.File.Move("ESClientLoader.bak", "ESClientLoader.exe")
         End Try
+    End Sub
+End Class
+
+Public Class LoginTests2003
+    Inherits HostTest
+
+    Public Sub New()
+        MyBase.New("11.0")
+    End Sub
+
+    <Fact>
+    Public Sub LoginAndLogoutRunWithoutRibbon()
+        AddInField("RibbonXControl", "myRibbonUI").SetValue(Nothing, Nothing)
+        Run("login " & ConnState)
+        Assert.True(Host.AddIn.checkUserLogin("any", 8080, "casedb", "ALICE"))
+        Run("op logout")
+        Assert.False(Host.AddIn.checkUserLogin("any", 8080, "casedb", "ALICE"))
+        Assert.DoesNotContain("error:", Output)
     End Sub
 End Class

@@ -9,6 +9,7 @@ Public Class RibbonTests
 
     <Fact>
     Public Sub RibbonCallbacksAnswerFromTheMenuState()
+        Assert.True(Host.AddIn.IsNotCaseBook())
         Assert.Equal("Workbench", Cb("getLabel", "Menu_4"))
         Assert.Equal("", Cb("getLabel", "MenuStyle"))
         Assert.Equal("##", Cb("getLabelRibbonX", "MenuStyle"))
@@ -32,15 +33,27 @@ Public Class RibbonTests
             Assert.Equal(expected(v), String.Concat(flags.Select(Function(f) If(AddInField("modAddin", f).GetValue(Nothing), "T", "F"))))
             Dim ui As String = CType(h.AddIn, IRibbonExtensibility).GetCustomUI("")
             Assert.Equal(v < "14", ui.Contains("""MenuDesign""") AndAlso Not ui.Contains("MenuDesign2007"))
-            h.Ribbon.Calls.Clear()
-            h.AddIn.GetXlOperator().InvalidateAll()
-            If v < "14" Then
-                Assert.True(h.Ribbon.Calls.All(Function(c) c = "Invalidate"))
-            Else
-                Assert.Contains("InvalidateControl:MenuStyle", h.Ribbon.Calls)
+            If h.Ribbon IsNot Nothing Then
+                h.Ribbon.Calls.Clear()
+                h.AddIn.GetXlOperator().SetBookProp(2, True, False, False)
+                If v < "14" Then
+                    Assert.True(h.Ribbon.Calls.All(Function(c) c = "Invalidate"))
+                Else
+                    Assert.Contains("InvalidateControl:MenuStyle", h.Ribbon.Calls)
+                End If
             End If
             h.Unload()
         Next
+    End Sub
+
+    <Fact>
+    Public Sub LoginLogoutAndBookTypeRefreshWhatChanged()
+        Run("login " & ConnState)
+        Assert.Contains("Invalidate", Host.Ribbon.Calls)
+        Run("newbook", "saveas /tmp/escase/case1.xlsx", "newbook", "invalidations", "book case1.xlsx")
+        Assert.Equal({}, {"btnModPwd", "btnCal", "MyGroupWork"}.Except(Host.Ribbon.Calls.Select(Function(c) c.Split(":"c).Last)))
+        Run("invalidations", "op logout")
+        Assert.Contains("Invalidate", Host.Ribbon.Calls)
     End Sub
 
     <Fact>

@@ -28,9 +28,12 @@ Public Class Host
         Dim connect As Extensibility.IDTExtensibility2 = CreateObject(ComAddIn.ProgId)
         connect.OnConnection(Xl, Extensibility.ext_ConnectMode.ext_cm_Startup, ComAddIn, Nothing)
         AddIn = ComAddIn.Object
-        UIXml.LoadXml(CType(AddIn, IRibbonExtensibility).GetCustomUI("Microsoft.Excel.Workbook"))
-        Ribbon = New RibbonUI
-        CallByName(AddIn, UIXml.DocumentElement.GetAttribute("onLoad"), CallType.Method, Ribbon)
+        ' Excel 2003 (11.0) has no ribbon: it asks for no ribbon XML and loads none.
+        If Val(version) >= 12 Then
+            UIXml.LoadXml(CType(AddIn, IRibbonExtensibility).GetCustomUI("Microsoft.Excel.Workbook"))
+            Ribbon = New RibbonUI
+            CallByName(AddIn, UIXml.DocumentElement.GetAttribute("onLoad"), CallType.Method, Ribbon)
+        End If
         connect.OnStartupComplete(Nothing)
         m_oTimer.Start()
     End Sub
