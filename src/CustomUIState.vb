@@ -142,9 +142,9 @@ Friend Class CustomUIState
         If Not String.IsNullOrEmpty(strLists) AndAlso strLists.Length > 0 AndAlso strLists <> ",,," Then
             ' The input is three sections split by ",,,", in the order id, title, description.
             Dim lst() As String = Split(strLists, ",,,")
-            lstSh = Split(lst.GetValue(0).ToString, "")
-            lstRt = Split(lst.GetValue(1).ToString, "")
-            lstDsc = Split(lst.GetValue(2).ToString, "")
+            lstSh = Split(lst.GetValue(0).ToString, ",")
+            lstRt = Split(lst.GetValue(1).ToString, ",")
+            lstDsc = Split(lst.GetValue(2).ToString, ",")
             count = lstSh.Length
         End If
         oRuleTopMenu.SetAttribute("categoryNumber", count)
@@ -166,9 +166,7 @@ Friend Class CustomUIState
             End If
             With menuNode
                 .SetAttribute("title", rt)
-                ' This rewrites the child's id attribute, but m_hMenu keeps the child under its
-                ' old key.
-                .SetAttribute("id", sh)
+                .SetAttribute("obj_id", sh)
                 .SetAttribute("description", rdsc)
                 .SetAttribute("dynamicPanelPara", rtId)
             End With
@@ -205,7 +203,7 @@ Friend Class CustomUIState
             If strLists = "," Then Return
             ' The expected form is names, then ",,", then full names, for example
             ' "a,b,,Alpha,Beta". That gives the ids Tmp_a and Tmp_b with the labels "Alph" and
-            ' "Beta".
+            ' "Beta", and the full names as obj_name.
             Dim tmps As Array = Split(strLists, ",,")
             Dim lstName As Array = Split(tmps.GetValue(0).ToString, ",")
             Dim lstFullName As Array = Split(tmps.GetValue(1).ToString, ",")
@@ -223,10 +221,10 @@ Friend Class CustomUIState
                 Dim tmpCursor As String = prefix & tmpName
                 With oNode
                     .SetAttribute("id", tmpCursor)
-                    ' Each full name needs at least four characters, and there must be a full name
-                    ' for every name, or Substring and the index throw.
-                    .SetAttribute("label", lstFullName(i).Substring(0, 4))
+                    ' There must be a full name for every name, or the index throws.
+                    .SetAttribute("label", Left(lstFullName(i), 4))
                     .SetAttribute("obj_id", tmpName)
+                    .SetAttribute("obj_name", lstFullName(i))
                     .SetAttribute("onAction", onAction)
                     ' Only the first recent item gets an image callback.
                     If (i = 0) Then .SetAttribute("getImage", "loadImage")
@@ -340,14 +338,14 @@ Friend Class CustomUIState
 
     Friend Shared ReadOnly Property ShtVisible As Boolean
         Get
-            Dim oEl As XmlElement = getNode("ShtCateg")
+            Dim oEl As XmlElement = getNode(topPrefix & CESEnum_TopMenu.Rule)
             ' categoryNumber must be present and numeric, or CInt throws.
             Return (CInt(oEl.GetAttribute("categoryNumber")) > 0)
         End Get
     End Property
     Friend Shared ReadOnly Property ShtRuleCutVisible As Boolean
         Get
-            Dim oEl As XmlElement = getNode("RulePanel")
+            Dim oEl As XmlElement = getNode("RulePanelTrace")
             Return (CInt(oEl.GetAttribute("categoryNumber")) > 0)
         End Get
     End Property

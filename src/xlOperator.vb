@@ -33,6 +33,7 @@ Public Class xlOperator
             For Each oNode As System.Xml.XmlElement In oMenu.ChildNodes
                 Dim oBtn As Microsoft.Office.Core.CommandBarButton = oBar.Controls.Add(Type:=1, Temporary:=True)
                 oBtn.Caption = CustomUIState.Label(oNode.GetAttribute("id"))
+                oBtn.FaceId = CustomUIState.faceId(CInt(oNode.GetAttribute("actValue")))
                 oBtn.Tag = oNode.GetAttribute("id")
                 AddHandler oBtn.Click, AddressOf MenuButton_Click
                 m_oMenuButtons.Add(oBtn)
@@ -64,6 +65,7 @@ Public Class xlOperator
     ''' </summary>
     Public Sub logout()
         LoginMenuStateChanged(False, False, False, False, "", "", "")
+        SetRuleCut("")
         SetBookProp(CESEnum_BookType.BkNone, True, False, False)
         InvalidateAll()
         RaiseEvent afterLogout()
@@ -158,13 +160,22 @@ Public Class xlOperator
         CustomUIState.TabVisible = tabVisible
         CustomUIState.Security = security
         CustomUIState.Visible("btnLogin") = Not loginOk
-        CustomUIState.Visible(CESEnum_TopMenu.Design) = isDesigner
+        CustomUIState.Visible("MenuDesign2007") = isDesigner
+        CustomUIState.Visible("MenuDesign") = isDesigner
         CustomUIState.createTmpRecent(tmpLists)
         CustomUIState.createCaseRecent(caseLists)
         CustomUIState.createShortCut(shortCutLists)
         CustomMenu.showTmpRecent()
         CustomMenu.showCaseRecent()
         CustomMenu.showShortCut()
+    End Sub
+
+    ''' <summary>
+    ''' The client hands its rule cuts: ids, titles and descriptions split by ",,,", the items by ",".
+    ''' </summary>
+    Public Sub SetRuleCut(ByVal ruleCutLists As String)
+        CustomUIState.createRuleCut(ruleCutLists)
+        CustomMenu.showRuleCut()
     End Sub
 
     Public Sub InvalidateAll()

@@ -9,6 +9,10 @@ Public Class CommandTests
         Run("login " & ConnState)
         Assert.Contains("client: ButonClick(MyWork, , 0)", Run("click Menu_4"))
         Assert.Contains("client: ButonClick(MyWork, t, 3)", Run("call ShowWorkBench ""t"" 3"))
+        Dim out As String = Run("click Tmp_New", "click Tmp_Open", "click Case_New", "click Case_Open", "click Case_List")
+        For Each para As String In {"TmpNew", "TmpOpen", "CaseSave", "FillSelect", "MyWork"}
+            Assert.Contains("client: ButonClick(" & para & ", , 0)", out)
+        Next
     End Sub
 
     <Fact>
@@ -22,10 +26,10 @@ Public Class CommandTests
     <Fact>
     Public Sub RecentItemsAndShortcutsCarryTheirIds()
         Run("login " & ConnState)
-        Assert.Contains("client: OpenTmp(T02, )", Run("click Tmp_T02"))
+        Assert.Contains("client: OpenTmp(T02, 请假单)", Run("click Tmp_T02"))
         Assert.Contains("client: NewCase(C01, , False)", Run("click Case_C01"))
         Assert.Contains("client: NewCase(T02, 2, True)", Run("click ShtCut2"))
-        Assert.DoesNotContain("client:", Run("click RuleCut1", "click Case_New"))
+        Assert.Contains("client: RuleCutApply(R01, , )", Run("click RuleCut1"))
     End Sub
 
     <Fact>

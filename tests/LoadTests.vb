@@ -6,9 +6,10 @@ Public Class LoadTests
     <Fact>
     Public Sub AddInLoadsGivesRibbonAndUnloads()
         Assert.True(Host.AddIn.Connected())
-        Assert.Contains("Button_Click", CType(Host.AddIn, Microsoft.Office.Core.IRibbonExtensibility).GetCustomUI(""))
+        Assert.Contains("label=""Login""", CType(Host.AddIn, Microsoft.Office.Core.IRibbonExtensibility).GetCustomUI(""))
         Assert.Equal(IO.Path.GetDirectoryName(GetType(ESClient10.Connect).Assembly.Location), Host.AddIn.GetInstallPath())
         Assert.Equal(2, Host.Xl.CommandBars("Cell").Controls.Cast(Of Object).Count(Function(c) c.Tag = "CellSave" OrElse c.Tag = "CellHelp"))
+        Assert.Equal(3, Host.Xl.CommandBars("Cell").Controls.Cast(Of Object).First(Function(c) c.Tag = "CellSave").FaceId)
         Host.Unload()
         Assert.False(Host.AddIn.Connected())
         Assert.Equal(0, Host.Xl.CommandBars("Cell").Controls.Cast(Of Object).Count(Function(c) c.Tag = "CellSave"))

@@ -136,6 +136,7 @@ Namespace ESClientEvent
         Public Sub SetExcelOpt(ByVal xlOperator As Object)
             s_oOperator = xlOperator
             Print("SetExcelOpt", xlOperator.GetType.Name)
+            xlOperator.SetRuleCut(Data("RuleCutLists", ""))
         End Sub
 
         Public Sub OnWorkbookActivate(ByVal fullName As String, ByVal name As String)

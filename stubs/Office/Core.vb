@@ -143,6 +143,7 @@ Namespace Microsoft.Office.Core
     Public Class CommandBarButton
         Inherits CommandBarControl
         Public Event Click(Ctrl As CommandBarButton, ByRef CancelDefault As Boolean)
+        Public Property FaceId As Integer
 
         ''' <summary>Clicks the button: raises Click.</summary>
         Public Overrides Sub Execute()
