@@ -606,6 +606,7 @@ Friend Class ConnectBase
             m_oOperator.logout()
             Exit Function
         Catch ex As Exception
+            errMsg = ex.Message
             Exit Function
         End Try
     End Function
@@ -812,6 +813,7 @@ Friend Class ConnectBase
             m_oOperator.logout()
             Exit Function
         Catch ex As Exception
+            errMsg = ex.Message
             Exit Function
         End Try
     End Function
@@ -976,7 +978,7 @@ Friend Class ConnectBase
             End If
 
         Catch exp As COMException
-
+            m_oOperator.logout()
         Catch ex As Exception
             ShowError(ex, ResourceExternal.LoadResString(11364))
         Finally

@@ -73,8 +73,9 @@ Class CustomUI
         Dim imageMso As String = ""
         For Each oNode_ As System.Xml.XmlElement In oNode.ChildNodes
             With oNode_
+                Dim sSize As String = ""
                 If .Attributes.GetNamedItem("size") IsNot Nothing Then
-                    sXml &= "<box><button size=""" & .GetAttribute("size") & """ "
+                    sSize = " size=""" & .GetAttribute("size") & """"
                 End If
 
                 ' A LabelID containing "CUI" names a resource that holds the image name. Any other
@@ -90,10 +91,10 @@ Class CustomUI
                 ' Buttons wired to onBtnClick are rewritten to call onMenuClick and keep their
                 ' label. Others keep their own handler and get no label.
                 If .GetAttribute("onAction") = "onBtnClick" Then
-                    sXml &= "<button label=""" & .GetAttribute("label") & """ imageMso=""" & imageMso & """ onAction=""onMenuClick"" id=""" & LabelID & """/>"
+                    sXml &= "<button" & sSize & " label=""" & .GetAttribute("label") & """ imageMso=""" & imageMso & """ onAction=""onMenuClick"" id=""" & LabelID & """/>"
 
                 Else
-                    sXml &= "<button onAction=""" & .GetAttribute("onAction") & """ imageMso=""" & imageMso & """ id=""" & LabelID & """/>"
+                    sXml &= "<button" & sSize & " onAction=""" & .GetAttribute("onAction") & """ imageMso=""" & imageMso & """ id=""" & LabelID & """/>"
                 End If
 
             End With

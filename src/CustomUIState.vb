@@ -212,7 +212,7 @@ Friend Class CustomUIState
             If tmps.Length > 2 Then
                 Dim idx As Integer = strLists.IndexOf(",,")
                 lstName = Split(strLists.Substring(0, idx), ",")
-                lstFullName = Split(strLists.Substring(idx + 1), ",")
+                lstFullName = Split(strLists.Substring(idx + 2), ",")
             End If
             Dim i As Integer = 0
             For Each tmpName As String In lstName

@@ -56,7 +56,7 @@ Friend Class ESF_CustomFunction
         bMinus = (mny < 0)
 
         '四舍五入
-        mny = System.Math.Abs(System.Math.Round(mny, 2))
+        mny = System.Math.Abs(System.Math.Round(mny, 2, MidpointRounding.AwayFromZero))
 
         '取整数与小数部分存储以便处理小数位和整数位
         rtnMny = Int(mny)

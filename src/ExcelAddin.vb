@@ -54,6 +54,7 @@ Friend Class ExcelAddin
                 ' that is already gone does nothing.
                 NativeMethods.RegDeleteValue(DelesubKey, addin)
                 NativeMethods.RegDeleteValue(DelesubKey, xlEvent)
+                NativeMethods.RegCloseKey(DelesubKey)
             End If
         Catch ex As Exception
         Finally
@@ -182,7 +183,11 @@ Friend Class ExcelAddin
     End Sub
 
     Friend Shared Sub saveBook(ByVal fileName As String)
-        modAddin.m_oXl.ActiveWorkbook.Save()
+        If String.IsNullOrEmpty(fileName) Then
+            modAddin.m_oXl.ActiveWorkbook.Save()
+        Else
+            modAddin.m_oXl.ActiveWorkbook.SaveAs(fileName)
+        End If
     End Sub
 
     Friend Shared Function activeNotWorkSheet() As Boolean
@@ -235,7 +240,7 @@ Friend Class ExcelAddin
     End Sub
 
     ''' <summary>
-    ''' picHash must be a table when any shape qualifies, because Add is called on it directly.
+    ''' Without a picHash a table of its own is used, because Add is called on it directly.
     ''' Add also throws if an ID is already present, e.g. when a table is reused across calls.
     ''' </summary>
     Friend Shared Function GetShapeAttribute(Optional ByVal IsAllSheet As Boolean = False, Optional ByRef picHash As Hashtable = Nothing) As String
@@ -243,6 +248,7 @@ Friend Class ExcelAddin
         Dim root As System.Xml.XmlElement
         Dim ShpType As Integer = 0 '0' for pic     1 picture     2 OLE
         Dim shp As Integer
+        If picHash Is Nothing Then picHash = New Hashtable
         root = mydoc.CreateElement(ESBasic.Consts.GetStringConst("shapes"))
         mydoc.AppendChild(root)
         For Each shtmp As VBA.Worksheet In modAddin.m_oXl.Worksheets

@@ -26,6 +26,7 @@ Module ModPubFunc
         retStr = Replace(retStr, "\", "_")
         retStr = Replace(retStr, "*", "_")
         retStr = Replace(retStr, ":", "_")
+        retStr = Replace(retStr, "?", "_")
         retStr = Replace(retStr, """", " ")
         ReplaceFileName = retStr
     End Function
@@ -173,9 +174,9 @@ Module ModPubFunc
         If r > 32 Then Return True '正常打开,返回真.这个32是微软定的一个常量,没有为什么.
         If r = SE_ERR_NOASSOC Then
             ''如果出了SE_ERR_NOASSOC错误,则采用另外一种方法,ShellExecuteA对excel(可能其他的也一样)还有个BUG，导致打不开文件
-            errStr = "rundll32.exe shell32.dll,OpenAs_RunDLL " & lpFile
+            errStr = "shell32.dll,OpenAs_RunDLL " & lpFile
             '第二个参数的意思是打开方式,我们这里把嵌套的shell调用这个程序,给出文件名,让系统来选择合适的程序打开
-            r = ShellExecute(0, "open", "rundll32.exe", errStr, 0, SW_SHOWDEFAULT)
+            r = ShellExecute(0, "open", "rundll32.exe", errStr, Nothing, SW_SHOWDEFAULT)
             If r > 32 Then Return True
         End If
 

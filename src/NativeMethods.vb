@@ -25,6 +25,8 @@ Friend Class NativeMethods
     End Function
     <DllImport("advapi32.dll", CharSet:=CharSet.Auto)> Friend Shared Function RegDeleteValue(ByVal hKey As Integer, ByVal lpValueName As String) As Integer
     End Function
+    <DllImport("advapi32.dll")> Friend Shared Function RegCloseKey(ByVal hKey As Integer) As Integer
+    End Function
     <DllImport("advapi32.dll", CharSet:=CharSet.Auto)> Friend Shared Function RegEnumValue(ByVal hKey As Integer, ByVal dwIndex As Integer, ByVal lpValueName As StringBuilder, ByRef lpcValueName As Integer, ByVal lpReserved As Integer, ByRef lpType As Integer, ByVal lpData As Integer, ByRef lpcbData As Integer) As Integer
     End Function
 End Class

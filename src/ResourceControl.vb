@@ -236,7 +236,7 @@ Friend Class ResourceControl
                 If tmp <= 0 Then
                     Exit For
                 End If
-                str = Mid(str, 1, tmp - 1) & "“" & params(i) & "”" & Mid(str, tmp + 1)
+                str = Mid(str, 1, tmp - 1) & ChrW(&H201C) & params(i) & ChrW(&H201D) & Mid(str, tmp + 2)
             Next
         End If
 

@@ -51,13 +51,13 @@ Module modSafeSendKey
         End If
 
         If keyStateBefore(VK_CAPITAL) <> keyStateAfter(VK_CAPITAL) Then
-            keybd_event(VK_CAPITAL, &H45, KEYEVENTF_EXTENDEDKEY, 0)
-            keybd_event(VK_CAPITAL, &H45, KEYEVENTF_EXTENDEDKEY Or KEYEVENTF_KEYUP, 0)
+            keybd_event(VK_CAPITAL, &H3A, 0, 0)
+            keybd_event(VK_CAPITAL, &H3A, KEYEVENTF_KEYUP, 0)
         End If
 
         If keyStateBefore(VK_SCROLL) <> keyStateAfter(VK_SCROLL) Then
-            keybd_event(VK_SCROLL, &H45, KEYEVENTF_EXTENDEDKEY, 0)
-            keybd_event(VK_SCROLL, &H45, KEYEVENTF_EXTENDEDKEY Or KEYEVENTF_KEYUP, 0)
+            keybd_event(VK_SCROLL, &H46, 0, 0)
+            keybd_event(VK_SCROLL, &H46, KEYEVENTF_KEYUP, 0)
         End If
     End Sub
 

@@ -228,7 +228,7 @@ Public Class xlOperator
     End Sub
 
     Public Function GetShapeAttribute(Optional ByVal IsAllSheet As Boolean = False) As String
-        Return ExcelAddin.GetShapeAttribute(IsAllSheet, New Hashtable)
+        Return ExcelAddin.GetShapeAttribute(IsAllSheet)
     End Function
 
     Public Function GetWebContent(ByRef xml As String, ByVal sBk As String, ByVal tabs As String, Optional ByVal sPath As String = "", Optional ByRef errMsg As String = "") As Boolean

@@ -30,6 +30,10 @@ Public Class CommandTests
         Assert.Contains("client: NewCase(C01, , False)", Run("click Case_C01"))
         Assert.Contains("client: NewCase(T02, 2, True)", Run("click ShtCut2"))
         Assert.Contains("client: RuleCutApply(R01, , )", Run("click RuleCut1"))
+        Dim json As String = IO.Path.Combine(IO.Path.GetTempPath, "recent.json")
+        IO.File.WriteAllText(json, IO.File.ReadAllText(ConnState).Replace("T01,T02,,Invoice template,请假单", "T01,T02,T03,,Invoice template,,请假单"))
+        Run("op logout", "login " & json)
+        Assert.Contains("client: OpenTmp(T03, 请假单)", Run("click Tmp_T03"))
     End Sub
 
     <Fact>

@@ -19,6 +19,12 @@ Public Class DialogTests
     End Sub
 
     <Fact>
+    Public Sub MessageTemplatesTakeTheirParameters()
+        Dim getErrMsg As Reflection.MethodInfo = GetType(ESClient10.Connect).Assembly.GetType("ESClient10.ResourceControl").GetMethod("GetErrMsg")
+        Assert.Equal("Sheet " & ChrW(&H201C) & "Calc" & ChrW(&H201D) & " has " & ChrW(&H201C) & "2" & ChrW(&H201D) & " errors", getErrMsg.Invoke(Nothing, {"Sheet %s has %s errors", New Object() {"Calc", 2}}))
+    End Sub
+
+    <Fact>
     Public Sub AboutNumberBoxesTakeDigitsOnly()
         Dim frm As New ESClient10.frm_AboutMe
         Dim keyPress As Reflection.MethodInfo = GetType(ESClient10.frm_AboutMe).GetMethod("Number_KeyPress", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)

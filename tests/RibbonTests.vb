@@ -21,6 +21,11 @@ Public Class RibbonTests
         Assert.Equal("Rule cut", Cb("getShtRuleLabel", "RuleCut1"))
         Assert.Equal("<menu itemSize=""large"" id=""ReportTmpList""><button onAction=""Button_Click"" imageMso=""FileNew"" id=""Tmp_New""/>" &
                      "<button onAction=""Button_Click"" imageMso=""FileOpen"" id=""Tmp_Open""/></menu>", Cb("getTmpContent", "TmpRecent2"))
+        Dim tmpNew As Xml.XmlElement = CType(AddInField("CustomUIState", "m_oXml").GetValue(Nothing), Xml.XmlDocument).SelectSingleNode("//*[@id='Tmp_New']")
+        tmpNew.SetAttribute("size", "large")
+        Dim menu As New Xml.XmlDocument
+        menu.LoadXml(Cb("getTmpContent", "TmpRecent2"))
+        Assert.Equal("large", menu.SelectSingleNode("//button[@id='Tmp_New']/@size").Value)
         Assert.Contains("ActivateTab:MyTab", Host.Ribbon.Calls)
     End Sub
 
