@@ -18,6 +18,7 @@ Module modCalFormulaDeep
                 oRNode.RemoveAttribute("isfb")
                 oRNode.RemoveAttribute("stabsf")
                 oRNode.RemoveAttribute("etabsf")
+                oRNode.RemoveAttribute("srelc")
             Next
             For Each oRNode In oList
                 f_getFormulaDeepth(oFs, oRNode, errMsg)
@@ -26,8 +27,8 @@ Module modCalFormulaDeep
     End Sub
 
     Private Function f_getFormulaDeepth(ByRef oFs As XmlElement, ByRef rcNode As XmlElement, ByRef errMsg As String, Optional ByVal ids As String = "") As Integer
-        ' A stored srelc is returned at once, so each rc node's depth is worked out only once and
-        ' later lookups reuse it.
+        ' A stored srelc is returned at once, so an rc node's depth is worked out again only after
+        ' f_calculateFsDeepth clears it; other lookups reuse it.
         If Not rcNode.Attributes.GetNamedItem("srelc") Is Nothing Then
             Return CInt(rcNode.GetAttribute("srelc"))
         End If

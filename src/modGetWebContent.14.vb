@@ -206,7 +206,7 @@ ErrHand:
 
         ret = Mid(s, iNewP, lp - iNewP - IIf(k, 1, 0))
         ' sMise2 is "" when the scan ran off the end of s without finding a delimiter.
-        If lp - 1 > j Then
+        If Not k Then
             sMise2 = ""
         Else
             sMise2 = Mid(s, lp - 1, 1)

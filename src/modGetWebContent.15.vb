@@ -229,7 +229,7 @@ Err:
         Dim Area As New tArea
         Dim myArea As New tArea
 
-        On Error Resume Next
+        On Error GoTo errProc
         ' Elements must be created by the document that will hold them, which relies on rcNode
         ' sharing PasNode's document.
         moXML = PasNode.OwnerDocument
@@ -289,7 +289,7 @@ errProc:
         moXML.LoadXml(s)
 
         Dim oRoot As XmlElement = moXML.DocumentElement
-        oNode = oRoot.SelectSingleNode("/Workbook/Sheet[@name='" & sheetName & "']")
+        oNode = oRoot.SelectSingleNode("/Workbook/Sheet[@name=concat('" & Replace(sheetName, "'", "',""'"",'") & "','')]")
         If oNode Is Nothing Then GoTo TheEnd
 
         f_currentSheet = oNode.GetAttribute("current")

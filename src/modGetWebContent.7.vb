@@ -209,7 +209,7 @@ Li_Exit:
         c1 = c.Column
         ' Formulas are grouped by sheet and R1C1 text. Relative references make copied formulas
         ' identical, e.g. B2 and B3 both hold =R[-1]C+1.
-        xeF = fsNode.SelectSingleNode("Formula[@sheet='" & sheetId & "' and @f='" & sf & "']")
+        xeF = fsNode.SelectSingleNode("Formula[@sheet='" & sheetId & "' and Pcs=concat('" & Replace(sf, "'", "',""'"",'") & "','')]")
         If xeF Is Nothing Then
             '新构建公式定义及位置信息
             xeF = moXML.CreateElement("Formula")
@@ -251,7 +251,7 @@ Li_Exit:
             xeF.AppendChild(xePc)
             xePc.InnerText = sf
         Else
-            xePc = xeF.SelectSingleNode("FmlF")
+            xePc = xeF.SelectSingleNode("Pc")
             ' Only the last FmlR for this sheet and column is offered to fs_mergeRc. When it
             ' cannot take this cell, a new single-cell range is started.
             rs = xePc.selectNodes("FmlR[@sheet='" & sheetId & "' and @c1='" & c1 & "']")
@@ -272,7 +272,7 @@ Li_Exit:
                     .SetAttribute("r2", r)
                     .SetAttribute("c2", c1)
                 End With
-                xePc = xeF.SelectSingleNode("FmlS0")
+                xePc = xeF.SelectSingleNode("FmlS")
                 fs_insertPc(xePc, xe, r, c1, errMsg)
             End If
         End If

@@ -53,7 +53,7 @@ Partial Module modGetWebContent
                     '只考虑包含公式的单元格
                     If Not CBool(rg.Cells(1, 1).HasFormula) Then GoTo no_f1
                     s_Formula = rg.Cells(1, 1).FormulaR1C1
-                    n = CType(fsNode.SelectSingleNode("Worksheet[@si=""" & shIndex & """]/Formula[@expression=""" & s_Formula & """]"), XmlElement)
+                    n = CType(fsNode.SelectSingleNode("Formula[@si=""" & shIndex & """ and expression=concat('" & Replace(s_Formula, "'", "',""'"",'") & "','')]"), XmlElement)
                     If n Is Nothing Then
                         n = moXML.CreateElement("Formula")
                         fsNode.AppendChild(n)
@@ -121,9 +121,11 @@ no_f1:
         n = Nothing
         pn = Nothing
         nn = Nothing
+        f_getFormula_fld = True
         Exit Function
 
 errH:
+        errMsg = errMsg & vbCrLf & Err.Description
     End Function
 
     Private Function fs_mergeRc(ByVal rcNode As XmlElement, ByVal c As Excel.Range, ByVal flag As String) As Boolean
@@ -131,16 +133,16 @@ errH:
         Dim fc As Boolean
         fc = False
         If rcNode Is Nothing Then Exit Function
-        If flag = "true" Then flag = "r1"
+        If flag = "true" Then flag = "r" Else flag = "c"
         Dim r As Integer
-        If rcNode.Attributes.GetNamedItem(flag & "1") Is Nothing Then
-            r = CInt(rcNode.GetAttribute(flag & "2"))
-        Else
+        If rcNode.Attributes.GetNamedItem(flag & "2") Is Nothing Then
             r = CInt(rcNode.GetAttribute(flag & "1"))
+        Else
+            r = CInt(rcNode.GetAttribute(flag & "2"))
         End If
-        If flag = "r1" Then
-            ' Merges only when the new cells start one step after the stored start. For example,
-            ' start 5 and a new range at row 6 spanning 2 rows give an end of 7.
+        If flag = "r" Then
+            ' Merges only when the new cells start one step after the stored end. For example,
+            ' end 5 and a new range at row 6 spanning 2 rows give an end of 7.
             If c.Row = r + 1 Then
                 fc = True
                 rc = c.Rows.Count

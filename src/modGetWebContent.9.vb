@@ -37,7 +37,7 @@ Partial Module modGetWebContent
         ' rowDt or colDt is the offset from the first part to cell c. For example, row1 = 5 and
         ' c.Row = 12 give rowDt = 7, so row 5 is compared with row 12.
         r1 = CInt(rcNode.GetAttribute(VB6.XML_ATT.row1))
-        c21 = CInt(rcNode.GetAttribute(VB6.XML_ATT.c22))
+        c21 = CInt(rcNode.GetAttribute(VB6.XML_ATT.c21))
         If flag = VB6.XML_ATT.f_c Then
             rowDt = c.Row - r1
         Else

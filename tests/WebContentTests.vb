@@ -178,11 +178,27 @@ Public Class WebContentTests
         Dim doc As XmlDocument = WebContent()
         For Each cell As String In {"2.3", "3.3", "4.3", "2.4", "3.4", "4.5"}
             Dim rc() As String = cell.Split("."c)
-            Assert.Equal(1, Count(doc, "//Formulas/Formula/Pc/FmlF[@r1='" & rc(0) & "' and @c1='" & rc(1) & "']"))
+            Assert.Equal(1, Count(doc, "//Formulas/Formula/Pc/*[@r1='" & rc(0) & "' and @c1='" & rc(1) & "']"))
         Next
         Dim dep As XmlNodeList = doc.SelectNodes("//Formulas//rc")
         Assert.Equal(1, dep.Count)
         Assert.Equal({"5", "2", "1"}, {"row1", "col1", "srelc"}.Select(Function(a) CType(dep(0), XmlElement).GetAttribute(a)).ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub CopiedFormulasShareOneEntry()
+        Dim ws As Excel.Worksheet = NewBook()
+        Host.Xl.Names.Add("Total", ws.Range("B5"))
+        ws.Range("B2:B3").Formula = "=IF(1,Total,0)"
+        ws.Range("C2:C3").Formula = "=IF($A$1=""x"",""it's"",0)"
+        ' The positions of each entry whose child holds the text, as r1-r2; entries apart by ";".
+        Dim at = Function(doc As XmlDocument, child As String, text As String, path As String) String.Join(";", doc.SelectNodes("//Formulas/Formula[" & child & "]").Cast(Of XmlElement).Where(Function(e) e(child).InnerText = text).Select(
+            Function(e) String.Join(",", e.SelectNodes(path).Cast(Of XmlElement).Select(Function(p) p.GetAttribute("r1") & "-" & p.GetAttribute("r2")))))
+        Dim cells As XmlDocument = WebContent()
+        Assert.Equal("2-2,3-3", at(cells, "Pcs", "=IF(1,Total,0)", "Pc/*[rc/@row1='5']"))
+        Assert.Equal("2-2,3-3", at(cells, "Pcs", "=IF(R1C1=""x"",""it's"",0)", "Pc/*"))
+        Dim fld As XmlDocument = WebContent("<Workbook><Sheet id='2' index='2' sheet='2'><r i='2' tsty='1' rindex='2' cindex='3' copytype='0' r1='2' r2='3' c1='3' c2='3' measure='1'/></Sheet></Workbook>")
+        Assert.Equal("2-3", at(fld, "expression", "=IF(R1C1=""x"",""it's"",0)", "ranges/r"))
     End Sub
 
     <Fact>
