@@ -85,6 +85,7 @@ endF:
                 Next
             End If
         Next
+        f_GetCharts = True
     End Function
 
  
@@ -126,10 +127,11 @@ endF:
             oX.SetAttribute("dataType", 1)
             oX.InnerText = cx
         Else
-            cs = Mid(cx, 1, i - 1)
+            cs = Mid([aS](0), 1, InStr(1, [aS](0), "!") - 1)
+            cs = Mid(cs, InStr(cs, "(") + 1)
             cx = Mid(cx, i + 1)
-            ' A quote after other text, as in =SERIES('Sales', keeps only what follows the quote
-            ' and drops the closing quote, giving Sales.
+            ' A quote after other text keeps only what follows the quote and drops the closing
+            ' quote.
             i = InStr(cs, "'")
             If i > 1 Then
                 cs = Mid(cs, i + 1)
@@ -164,9 +166,9 @@ endF:
 
         cx = [aS](1)
         cs = ""
-        ' An empty category part, as in =SERIES(,,Sheet1!$B$2:$B$5,1), falls back to the values
-        ' held in the series.
-        If cx <> "" Then
+        ' A category part with no sheet, such as an empty one in =SERIES(,,Sheet1!$B$2:$B$5,1),
+        ' falls back to the values held in the series.
+        If InStr(1, cx, "!") > 0 Then
             i = InStr(1, cx, "!")
             cs = Mid(cx, 1, i - 1)
             cx = Mid(cx, i + 1)
@@ -197,7 +199,7 @@ endF:
         i = InStr(1, cx, "!")
         If i > 0 Then cx = Mid(cx, i + 1)
         i = InStr(1, cx, "!")
-        cs = Mid(cx, 1, i - 1)
+        cs = Left([aS](2), Len([aS](2)) - Len(cx) - 1)
         cx = Mid(cx, i + 1)
         i = InStr(cs, "'")
         If i > 1 Then

@@ -295,7 +295,7 @@ Partial Module modGetWebContent
 
         i = i + 1
         maChartType(0, i) = XlChartType.xlStockVOHLC
-        maChartType(1, i) = 39
+        maChartType(1, i) = 40
     End Sub
 
     ''' <summary>

@@ -327,7 +327,8 @@ LabCountinue:
         axisNode.SetAttribute(AN_TickMarkSpacing, Ax.TickMarkSpacing) '坐标轴上刻度线间的距离
         axisNode.SetAttribute(AN_ReversePlotOrder, CInt(IIf(Ax.ReversePlotOrder = True, 1, 0))) '指定此坐标轴上的数值的显示顺序
 
-        axisNode.SetAttribute(AN_VisibleIfGraphHasDate, CInt(IIf(Ax.HasTitle = True, 1, 0))) '坐标轴是否显示
+        ' Axes fails for an axis the chart does not show, so every axis that gets here is shown.
+        axisNode.SetAttribute(AN_VisibleIfGraphHasDate, 1) '坐标轴是否显示
 
         '坐标轴的展示单位
         If Ax.HasDisplayUnitLabel = True Then

@@ -17,8 +17,10 @@ Partial Module modGetWebContent
         End If
         ' Assigning to an Integer rounds the size to the nearest whole number, with halves going
         ' to the even one: 10.5 becomes 10, 11.5 becomes 12.
-        If Not IsDBNull(oFont.Size) Then iFontSize = oFont.Size
-        sFontSize = iFontSize & clsContent.cstcPt
+        If Not IsDBNull(oFont.Size) Then
+            iFontSize = oFont.Size
+            sFontSize = iFontSize & clsContent.cstcPt
+        End If
         ' The default size is emitted as empty, so a 10.5 pt font, rounded to 10, is also dropped.
         If sFontSize = cstAttFontSize & clsContent.cstcPt Then sFontSize = ""
         If Not IsDBNull(oFont.Color) Then

@@ -206,6 +206,7 @@ L1:
             oStsNode.SetAttribute("c2", oC1)
             oStsNode.SetAttribute("xlid", oldXlId)
         End If
+        f_getFormatConditions2007 = True
 
 L2:
         Exit Function

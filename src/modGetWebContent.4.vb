@@ -38,7 +38,10 @@ Partial Module modGetWebContent
         'Then need to active the start sheet
         iSeq = TryCast(m_oXl.ActiveSheet, Excel.Worksheet).Index
         bkNode.SetAttribute(E007_SHEET_SEQU, CStr(iSeq))
-        For i = 1 To shCount
+        ' An error on sheet i resumes here, so the loop goes on with sheet i + 1; i starts at 0.
+ContinueFor:
+        On Error GoTo ErrHandler
+        For i = i + 1 To shCount
             'Get sheet name
             workSheet = m_oXl.ActiveWorkbook.Worksheets(i)
             sheetNm = workSheet.Name
@@ -48,7 +51,7 @@ Partial Module modGetWebContent
             End If
 
             'Add sheet attribute
-            bkSheetNode = bkNode.SelectSingleNode("//Sheet[@name='" & sheetNm & "']")
+            bkSheetNode = bkNode.SelectSingleNode("//Sheet[@name=concat('" & Replace(sheetNm, "'", "',""'"",'") & "','')]")
             ' Sheets that have no Sheet node in the loaded XML get no attributes.
             If Not bkSheetNode Is Nothing Then
                 If workSheet.Visible <> Excel.XlSheetVisibility.xlSheetVisible Then
@@ -72,15 +75,12 @@ Partial Module modGetWebContent
 
             End If
         Next
-' Errors resume here, which is past Next, so one failing sheet ends the loop for all later sheets.
-' The start sheet is still reactivated below.
-ContinueFor:
 
         ' Errors while restoring the start sheet are ignored so they cannot jump back into
         ' ErrHandler.
         On Error Resume Next
         '20070615, change sheet tab back if changed
-        If TryCast(m_oXl.ActiveSheet, Excel.Worksheet).Index <> iSeq Then TryCast(m_oXl.Worksheets(iSeq), Excel.Worksheet).Activate()
+        If TryCast(m_oXl.ActiveSheet, Excel.Worksheet).Index <> iSeq Then TryCast(m_oXl.ActiveWorkbook.Sheets(iSeq), Excel.Worksheet).Activate()
 
         Exit Sub
 ErrHandler:
@@ -152,11 +152,13 @@ ErrHandler:
                         backColorCode = ""
                     Else
                         backColorCode = getHTMLColor(CInt(fmtCondition.Interior.Color))
+                        lFontClr = fmtCondition.Interior.Color
                     End If
                 Else : If IsDBNull(fmtCondition.Interior.ColorIndex) Then
                         backColorCode = ""
                     Else
                         backColorCode = getHTMLColor(CInt(fmtCondition.Interior.Color))
+                        lFontClr = fmtCondition.Interior.Color
                     End If
                 End If
             End If
@@ -169,7 +171,7 @@ ErrHandler:
             If useBy = 0 Then
                 ' Reading borders from MergeArea makes a merged cell report the outer edges of the
                 ' whole merged block.
-                borderStyle = f_getCellBorders(c.MergeArea.Borders, cssAttNode, "")
+                borderStyle = f_getCellBorders(c.MergeArea.Borders, cssAttNode, errMsg)
             Else : If useBy = 1 Then
                     borderStyle = f_getCellBorders(c.MergeArea.Borders, cssAttNode, errMsg, useBy, fmtCondition.Borders)
                 End If
@@ -263,7 +265,7 @@ ErrHandler:
 
         End If
 
-        If horizontalAlignment = "_" Then horizontalAlignment = ""
+        If horizontalAlignment = "___" Then horizontalAlignment = ""
 
         If CBool(c.WrapText) Then
             textWrap = E_CELL_TEXTWRAP
@@ -279,7 +281,7 @@ ErrHandler:
         style = style & CStr(indentLevel) & E_SEPERATOR1
 
         'No value, no style return
-        If style = New String("_"c, 5) Then
+        If style = New String("_"c, 5) & "0_" Then
             ' Returning here leaves the caller's cssXlId unchanged and records no field id.
             Exit Sub
         End If

@@ -90,13 +90,12 @@ Partial Module modGetWebContent
         sFormat = Replace(sFormat, """€""", "c2-de")
 
 
-        ' Entries are keyed on both pic and picLocal. A format containing an apostrophe ends the
-        ' XPath literal early, and the resulting error goes to errExit.
-        oStyles = stsNode.SelectSingleNode("format[@pic='" & sFormat & "' and @picLocal='" & sFormatLocal & "']")
+        ' Entries are keyed on both pic and picLocal.
+        oStyles = stsNode.SelectSingleNode("format[@pic=concat('" & Replace(sFormat, "'", "',""'"",'") & "','') and @picLocal=concat('" & Replace(sFormatLocal, "'", "',""'"",'") & "','')]")
 
         If Not oStyles Is Nothing Then
             ' Style ist bereits hinzugefügt
-            oStyles.SetAttribute("flds", oStyles.GetAttribute("flds") & "|" & CStr(fldId))
+            oStyles.SetAttribute("fld", oStyles.GetAttribute("fld") & "|" & CStr(fldId))
             Exit Function
         End If
 

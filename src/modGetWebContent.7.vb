@@ -135,6 +135,7 @@ Partial Module modGetWebContent
                 End If
                 ' Error values and empty strings produce no V element.
                 If IsError(CType(c.Cells(1, 1), Excel.Range).Value) = False _
+                        AndAlso Not TypeOf CType(c.Cells(1, 1), Excel.Range).Value Is Integer _
                         AndAlso CType(c.Cells(1, 1), Excel.Range).Value IsNot Nothing _
                         AndAlso CType(c.Cells(1, 1), Excel.Range).Value.ToString <> "" Then
                     xe = moXML.CreateElement("V")
@@ -179,6 +180,7 @@ Partial Module modGetWebContent
         Else
             cssXlId = cssvXlId
         End If
+        f_createCellNode = True
 
 Li_Exit:
         xePc = Nothing
@@ -276,6 +278,7 @@ Li_Exit:
                 fs_insertPc(xePc, xe, r, c1, errMsg)
             End If
         End If
+        f_getFormula_cell = True
 
 LI_Exit:
         xeF = Nothing

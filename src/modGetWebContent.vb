@@ -157,7 +157,7 @@ Partial Module modGetWebContent
             For Each cCellClipboard In oUsed
                 bIsFormula = False
                 bHasValue = False
-                If Not IsError(TryCast(cCellClipboard.Cells(1, 1), Excel.Range).Value) AndAlso TryCast(cCellClipboard.Cells(1, 1), Excel.Range).Value IsNot Nothing AndAlso Not IsDBNull(TryCast(cCellClipboard.Cells(1, 1), Excel.Range).Value) Then
+                If Not IsError(TryCast(cCellClipboard.Cells(1, 1), Excel.Range).Value) AndAlso Not TypeOf TryCast(cCellClipboard.Cells(1, 1), Excel.Range).Value Is Integer AndAlso TryCast(cCellClipboard.Cells(1, 1), Excel.Range).Value IsNot Nothing AndAlso Not IsDBNull(TryCast(cCellClipboard.Cells(1, 1), Excel.Range).Value) Then
                     ' A cell holding only "VL" is treated as having no value.
                     If Trim(TryCast(cCellClipboard.Cells(1, 1), Excel.Range).Value2) <> "" AndAlso Trim(TryCast(cCellClipboard.Cells(1, 1), Excel.Range).Value2) <> "VL" Then
                         bHasValue = True
@@ -234,7 +234,7 @@ L0:
         On Error Resume Next
         ' The original sheet is reactivated before the selection is restored.
         If TryCast(m_oXl.ActiveSheet, Excel.Worksheet).Index <> lOldSheet Then
-            TryCast(m_oXl.Worksheets(lOldSheet), Excel.Worksheet).Activate()
+            TryCast(m_oXl.ActiveWorkbook.Sheets(lOldSheet), Excel.Worksheet).Activate()
         End If
         ' Khoi phuc vung chon
         If rSel.Address <> TryCast(m_oXl.Selection, Excel.Range).Address Then rSel.Select()

@@ -74,6 +74,7 @@ Public Class WebContentTests
         Dim series As XmlNode = doc.SelectSingleNode("//Charts/chart[@sheetIndex='1']/series/oneseries")
         Assert.Equal("$A$2:$A$3", series.SelectSingleNode("category/item[@resultsheetindex='2' and @row1='2' and @row2='3']/@spec").Value)
         Assert.Equal("$B$2:$B$3", series.SelectSingleNode("values/item[@col1='2' and @col2='2']/@spec").Value)
+        Assert.Equal(2, Count(doc, "//Charts/chart[@sheetIndex='1']/axes/Axis[@VisibleIfGraphHasDate='1']"))
         Assert.Equal(1, Count(doc, "//Pictures/picture[@sheetIndex='2' and @cell_top='2' and @cell_left='6']"))
         Dim fc As XmlElement = doc.SelectSingleNode("//FormatConditions/fcs[osts/@r1='3']/fc[@fco='5']")
         Assert.Equal("#FF0000", doc.SelectSingleNode("//CellCSS[@ATTID1N8455='" & fc.GetAttribute("osl") & "']/@ATTID3N8455").Value)
@@ -246,5 +247,40 @@ Public Class WebContentTests
             Assert.Equal("$B$3", Host.Xl.Selection.Address)
         Next
         Assert.Equal(Enumerable.Repeat({"Sheet1", "Calc"}, 4).SelectMany(Function(x) x), activated)
+    End Sub
+
+    <Fact>
+    Public Sub SheetWithAnApostropheAndTheSheetsAfterItGetTheirAttributes()
+        NewBook()
+        Host.Xl.ActiveSheet.Name = "Bob's"
+        Dim doc As XmlDocument = WebContent(bk:="<Workbook><Sheet name=""Bob's"" current='1'/><Sheet name='Sheet1' current='2'/></Workbook>")
+        For Each sh As String In {"Bob's", "Sheet1"}
+            Assert.Equal(1, Count(doc, "/WebContent/Workbook/Sheet[@name=""" & sh & """]/SheetAttribute/Sheet"))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ErrorValuesAreNotSentAsValues()
+        Dim ws As Excel.Worksheet = NewBook()
+        Run("type A1 #DIV/0!", "sheet Sheet1", "type A1 #N/A", "sheet Calc")
+        ws.Visible = Excel.XlSheetVisibility.xlSheetHidden
+        Dim doc As XmlDocument = WebContent()
+        Assert.Equal(1, Count(doc, "//Book/Sheet[@index='1']/Pc[@r='1' and @c1='1']"))
+        Assert.Equal(0, Count(doc, "//Book/Sheet[@index='1']/Pc/V"))
+        Assert.Equal(0, Count(doc, "//Book/Sheet[@index='2']/Pc"))
+    End Sub
+
+    <Fact>
+    Public Sub NumberFormatsListEveryFieldAndKeepApostrophes()
+        Dim ws As Excel.Worksheet = NewBook()
+        ws.Range("B2:B3").Value = 1
+        ws.Range("B2:B3").NumberFormat = "#'##0"
+        For Each a As String In {"B2", "B3"}
+            ws.Range(a).FormatConditions.Add(Excel.XlFormatConditionType.xlCellValue, 5, "=0").NumberFormat = "0.00"
+        Next
+        Dim r = Function(i As Integer, fi As Integer) "<r i='" & i & "' tsty='1' rindex='" & i & "' cindex='2' copytype='0' srcrindex='" & i & "' srccindex='2'><fld Sc='2' Ec='2' fi='" & fi & "'/></r>"
+        Dim doc As XmlDocument = WebContent("<Workbook><Sheet id='2' index='2' sheet='1'>" & r(2, 7) & r(3, 8) & "</Sheet></Workbook>")
+        Assert.Equal("7|8", doc.SelectSingleNode("//Links/format[@pic='0.00']/@fld").Value)
+        Assert.Equal(1, Count(doc, "//CellFormats/format[@picLocal=""#'##0""]"))
     End Sub
 End Class

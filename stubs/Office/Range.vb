@@ -215,6 +215,7 @@ Namespace Microsoft.Office.Interop.Excel
             Dim v As Object = Nothing, nf As Object = Nothing
             If d Is Nothing OrElse Not d.TryGetValue("V", v) OrElse v Is Nothing Then Return ""
             If TypeOf v Is String Then Return CStr(v)
+            If TypeOf v Is Integer Then Return ErrorNames.First(Function(n) ErrorCode(n) = CInt(v))
             If TypeOf v Is Boolean Then Return If(CBool(v), "TRUE", "FALSE")
             d.TryGetValue("NumberFormat", nf)
             Dim fmt = If(nf Is Nothing, "General", CStr(nf))
@@ -565,9 +566,15 @@ Namespace Microsoft.Office.Interop.Excel
 
     Friend Module XlRef
         Friend Const MaxRows As Integer = 1048576, MaxCols As Integer = 16384
+        ''' <summary>A typed error value is kept as Excel gives it back, an Integer code; numbers are Doubles.</summary>
+        Friend ReadOnly ErrorNames As String() = {"#NULL!", "#DIV/0!", "#VALUE!", "#REF!", "#NAME?", "#NUM!", "#N/A"}
         Private ReadOnly A1 As New Regex("(?<![A-Za-z0-9_.])(\$?)([A-Za-z]{1,3})(\$?)([0-9]{1,7})(?![A-Za-z0-9_(.!])")
         Private ReadOnly RC As New Regex("(?<![A-Za-z0-9_.])[Rr](\[-?[0-9]+\]|[0-9]+)?[Cc](\[-?[0-9]+\]|[0-9]+)?(?![A-Za-z0-9_(.!])")
         Private ReadOnly Quoted As New Regex("(""[^""]*""|'[^']*')")
+
+        Function ErrorCode(name As String) As Integer
+            Return &H800A0000 + {2000, 2007, 2015, 2023, 2029, 2036, 2042}(Array.IndexOf(ErrorNames, name))
+        End Function
 
         Function Given(o As Object) As Boolean
             Return o IsNot Nothing AndAlso Not TypeOf o Is System.Reflection.Missing

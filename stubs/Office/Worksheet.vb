@@ -191,12 +191,14 @@ Namespace Microsoft.Office.Interop.Excel
             d.Remove("F")
             If s IsNot Nothing AndAlso s.Length > 1 AndAlso s.StartsWith("=") Then
                 d("F") = If(r1c1, ToA1(s, r, c), s)
+            ElseIf Array.IndexOf(ErrorNames, s) >= 0 Then
+                d("V") = ErrorCode(s)
             ElseIf s <> "" Then
                 Dim nf As Object = Nothing
                 d.TryGetValue("NumberFormat", nf)
                 d("V") = If(CStr(nf) <> "@" AndAlso Double.TryParse(s, NumberStyles.Float, CultureInfo.CurrentCulture, x), CObj(x), s)
             ElseIf s Is Nothing AndAlso v IsNot Nothing AndAlso Not TypeOf v Is DBNull Then
-                d("V") = v
+                d("V") = If(TypeOf v Is Integer, CObj(CDbl(v)), v)
             End If
             Prune()
             Touch()
