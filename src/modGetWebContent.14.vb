@@ -15,10 +15,12 @@ Partial Module modGetWebContent
         rng = Mid(rngAddress, p + 1)
 
         p = InStr(sheetName, Chr(39))
-        ' A quoted sheet name drops everything up to the first quote and the final character.
+        ' A quoted sheet name drops everything up to the first quote and the final character, and
+        ' its doubled quotes become single ones.
         If p > 0 Then
             sheetName = Mid(sheetName, p + 1)
             sheetName = Left(sheetName, Len(sheetName) - 1)
+            sheetName = Replace(sheetName, "''", "'")
         End If
 
         If sheetName.StartsWith("[") Then
