@@ -86,8 +86,8 @@ Public Class WebContentTests
 
     <Fact>
     Public Sub ChartOnAQuotedSheetNameKeepsItsRanges()
-        Run("newbook", "prop A1 Worksheet.Name ""My Data""", "type A2 ""Pens""", "type B1 ""Sum""", "chart A1:B3")
-        Dim series As XmlNode = WebContent(bk:="<Workbook><Sheet name='My Data' current='1'/></Workbook>").SelectSingleNode("//Charts/chart/series/oneseries")
+        Run("newbook", "prop A1 Worksheet.Name ""Bob's Data""", "type A2 ""Pens""", "type B1 ""Sum""", "chart A1:B3")
+        Dim series As XmlNode = WebContent(bk:="<Workbook><Sheet name=""Bob's Data"" current='1'/></Workbook>").SelectSingleNode("//Charts/chart/series/oneseries")
         Assert.DoesNotContain("dialog:", Output)
         Assert.Equal("$A$2:$A$3", series.SelectSingleNode("category/item/@spec").Value)
         Assert.Equal("$B$2:$B$3", series.SelectSingleNode("values/item/@spec").Value)
