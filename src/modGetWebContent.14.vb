@@ -174,6 +174,13 @@ ErrHand:
         Resume ExitHand
 
     End Function
+    ''' <summary>
+    ''' s as an XPath string value, apostrophes and quotes included.
+    ''' </summary>
+    Private Function fs_xPathText(ByVal s As String) As String
+        Return "concat('" & Replace(s, "'", "',""'"",'") & "','')"
+    End Function
+
     Private Function fs_getToken(ByVal s As String, ByRef iNewP As Integer, ByRef sMise2 As String) As String
 
         Dim j As Integer

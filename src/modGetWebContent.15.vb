@@ -289,7 +289,7 @@ errProc:
         moXML.LoadXml(s)
 
         Dim oRoot As XmlElement = moXML.DocumentElement
-        oNode = oRoot.SelectSingleNode("/Workbook/Sheet[@name=concat('" & Replace(sheetName, "'", "',""'"",'") & "','')]")
+        oNode = oRoot.SelectSingleNode("/Workbook/Sheet[@name=" & fs_xPathText(sheetName) & "]")
         If oNode Is Nothing Then GoTo TheEnd
 
         f_currentSheet = oNode.GetAttribute("current")

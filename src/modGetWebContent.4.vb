@@ -51,7 +51,7 @@ ContinueFor:
             End If
 
             'Add sheet attribute
-            bkSheetNode = bkNode.SelectSingleNode("//Sheet[@name=concat('" & Replace(sheetNm, "'", "',""'"",'") & "','')]")
+            bkSheetNode = bkNode.SelectSingleNode("//Sheet[@name=" & fs_xPathText(sheetNm) & "]")
             ' Sheets that have no Sheet node in the loaded XML get no attributes.
             If Not bkSheetNode Is Nothing Then
                 If workSheet.Visible <> Excel.XlSheetVisibility.xlSheetVisible Then

@@ -91,7 +91,7 @@ Partial Module modGetWebContent
 
 
         ' Entries are keyed on both pic and picLocal.
-        oStyles = stsNode.SelectSingleNode("format[@pic=concat('" & Replace(sFormat, "'", "',""'"",'") & "','') and @picLocal=concat('" & Replace(sFormatLocal, "'", "',""'"",'") & "','')]")
+        oStyles = stsNode.SelectSingleNode("format[@pic=" & fs_xPathText(sFormat) & " and @picLocal=" & fs_xPathText(sFormatLocal) & "]")
 
         If Not oStyles Is Nothing Then
             ' Style ist bereits hinzugefügt

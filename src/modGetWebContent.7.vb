@@ -211,7 +211,7 @@ Li_Exit:
         c1 = c.Column
         ' Formulas are grouped by sheet and R1C1 text. Relative references make copied formulas
         ' identical, e.g. B2 and B3 both hold =R[-1]C+1.
-        xeF = fsNode.SelectSingleNode("Formula[@sheet='" & sheetId & "' and Pcs=concat('" & Replace(sf, "'", "',""'"",'") & "','')]")
+        xeF = fsNode.SelectSingleNode("Formula[@sheet='" & sheetId & "' and Pcs=" & fs_xPathText(sf) & "]")
         If xeF Is Nothing Then
             '新构建公式定义及位置信息
             xeF = moXML.CreateElement("Formula")

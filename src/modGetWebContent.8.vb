@@ -53,7 +53,7 @@ Partial Module modGetWebContent
                     '只考虑包含公式的单元格
                     If Not CBool(rg.Cells(1, 1).HasFormula) Then GoTo no_f1
                     s_Formula = rg.Cells(1, 1).FormulaR1C1
-                    n = CType(fsNode.SelectSingleNode("Formula[@si=""" & shIndex & """ and expression=concat('" & Replace(s_Formula, "'", "',""'"",'") & "','')]"), XmlElement)
+                    n = CType(fsNode.SelectSingleNode("Formula[@si=""" & shIndex & """ and expression=" & fs_xPathText(s_Formula) & "]"), XmlElement)
                     If n Is Nothing Then
                         n = moXML.CreateElement("Formula")
                         fsNode.AppendChild(n)
