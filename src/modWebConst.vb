@@ -27,7 +27,7 @@ Module modWebConst
     Public Const gc_ATT_SOURCE_CINDEX As String = "srccindex"
     Public Const gc_ATT_CSS As String = "css"
 
-    ' sheet attributes and cell styles (modGetWebContent.4)
+    ' sheet attributes and cell styles (modGetWebContent.SheetsAndCellStyles)
     Public Const E007_SHEET_SEQU As String = "seq"
     Public Const E010_SHEET_HIDDEN As String = "hidden"
     Public Const E011_IDS As String = "ids"
@@ -53,7 +53,7 @@ Module modWebConst
     Public Const E_EXCEPTION_GET_CELL_FONT As String = "Cannot read a cell font. "
     Public Const E_EXCEPTION_GET_CELL_BORDER As String = "Cannot read a cell border. "
 
-    ' border definitions (modGetWebContent.5)
+    ' border definitions (modGetWebContent.CellBorder)
     Public Const CES_NODE_BORDER As String = "Border"
     Public Const CES_PATH_BORDER As String = "Border[@define='"
     Public Const CES_ATTRIBUTE_ID As String = "id"
@@ -64,7 +64,7 @@ Module modWebConst
     Public Const CES_ATTRIBUTE_DEFINE As String = "define"
     Public Const DEFAULT_CELL_COLOR As String = "#000000"
 
-    ' number formats (modGetWebContent.6); the CCE… names are resource keys
+    ' number formats (modGetWebContent.NumberFormat); the CCE… names are resource keys
     Public Const gcPoint As String = "."
     Public Const CCEd4182b0ea894ea5be4b6f82df73aec As String = "CCEd4182b0ea894ea5be4b6f82df73aec"
     Public Const CCE38b44b1e2214aac9264afc9c1f340c9 As String = "CCE38b44b1e2214aac9264afc9c1f340c9"
@@ -138,7 +138,7 @@ Module modWebConst
     Public Const CCEa938ea6364c4485fbef75d33db45a123 As String = "CCEa938ea6364c4485fbef75d33db45a123"
     Public Const CCE36d81d55511347ccb463e63baaaca2b6 As String = "CCE36d81d55511347ccb463e63baaaca2b6"
 
-    ' charts (modGetWebContent.11)
+    ' charts (modGetWebContent.Chart)
     Public Const _width_38 As String = "width"
     Public Const _height_39 As String = "height"
     Public Const _top_40 As String = "top"
@@ -164,7 +164,7 @@ Module modWebConst
     Public Const _bottom_13 As String = "bottom"
     Public Const _datalabelheight_91 As String = "datalabelheight"
 
-    ' legends, chart groups and axes (modGetWebContent.12)
+    ' legends, chart groups and axes (modGetWebContent.ChartGroupsAndAxes)
     Public Const AN_AxisBetweenCategories As String = "AxisBetweenCategories"
     Public Const AN_AxisGroup As String = "AxisGroup"
     Public Const AN_AxisType As String = "AxisType"
@@ -240,7 +240,7 @@ Module modWebConst
     Public Const ET_Axis_Title As String = "Title"
     Public Const ET_Axis_TickLabels As String = "TickLabels"
 
-    ' cell addresses in chart series (modGetWebContent.13): two message keys, then the messages raised
+    ' cell addresses in chart series (modGetWebContent.ChartSeries): two message keys, then the messages raised
     Public Const MSG_CHART_SERIES_VALUES_SHEET_NOT_FOUND As String = "MSG_CHART_SERIES_VALUES_SHEET_NOT_FOUND"
     Public Const MSG_INVALID_CELL_ADDRESS As String = "MSG_INVALID_CELL_ADDRESS"
     Public Const MSG_INVALID_ROW_NAME As String = "Invalid row name."
@@ -249,12 +249,12 @@ Module modWebConst
     Public Const MSG_Row_Number_Not_valid As String = "The row number is not valid; allowed: {0}."
     Public Const cstrAllows As String = "1 to "
 
-    ' sheet names in messages and range addresses (modGetWebContent.14)
+    ' sheet names in messages and range addresses (modGetWebContent.FormulaTokens)
     Public Const SMP_CTSTQL As String = "'"
     Public Const SMP_CTSTQR As String = "'"
     Public Const chStringDelimited As String = "!"
 
-    ' formula positions (modGetWebContent.15): a placeholder is one more rc of the rg it names
+    ' formula positions (modGetWebContent.CellAddresses): a placeholder is one more rc of the rg it names
     Public Const TN_PCOD As String = "rngid"
     Public Const TN_PADR As String = "sheet"
     Public Const TN_PLACEHOLDER1 As String = "rc"
