@@ -311,7 +311,7 @@ Public Class Connect
             For Each cl As Microsoft.Office.Interop.Excel.Range In rng.Cells
                 If Not IsMerged(cl) Then
                     If Not cl.Value Is Nothing AndAlso Not String.IsNullOrEmpty(cl.Value) Then
-                        PubFunc.AppItemToList(CType(cl.Value, Object).ToString, ESF_combine, split)
+                        PubFunc.AppItemToList(cl.Value.ToString, ESF_combine, split)
                     End If
                 End If
             Next

@@ -348,14 +348,14 @@ Friend Class ConnectBase
     ''' Init. Init runs before the CesClientEvent instance is built, and the operator gets the
     ''' instance before any menu state is set.
     ''' </summary>
-    Friend Function outerLogin(ByRef cesClientEventObj) As Boolean
-        Dim card = JsonConvert.DeserializeAnonymousType(cesClientEventObj.ConnState, New With {.conn = New CESTypeConnState, .feature = 0, .cmdxml = "",
+    Friend Function outerLogin(ByRef oLoader) As Boolean
+        Dim oConnState = JsonConvert.DeserializeAnonymousType(oLoader.ConnState, New With {.conn = New CESTypeConnState, .feature = 0, .cmdxml = "",
                                                         .xlhost = 0, .xlformat = 0,
                                                         .appPath = "", .scax = ""})
-        ESClientEvent.CesClientEvent.Init(CType(card.conn, CESTypeConnState), CType(card.feature, Integer), CType(card.cmdxml, String),
-                                          CType(card.scax, String), CType(card.xlhost, Integer), CType(card.xlformat, Integer), CType(card.appPath, String), m_oOperator)
-        g_newConnState = CType(card.conn, CESTypeConnState)
-        m_ClientEvent = New ESClientEvent.CesClientEvent(cesClientEventObj)
+        ESClientEvent.CesClientEvent.Init(oConnState.conn, oConnState.feature, oConnState.cmdxml,
+                                          oConnState.scax, oConnState.xlhost, oConnState.xlformat, oConnState.appPath, m_oOperator)
+        g_newConnState = oConnState.conn
+        m_ClientEvent = New ESClientEvent.CesClientEvent(oLoader)
         m_ClientEvent.SetExcelOpt(m_oOperator)
         m_oOperator.m_ClientEvent = m_ClientEvent
         Application.EnableVisualStyles()
@@ -420,7 +420,7 @@ Friend Class ConnectBase
             Dim isEditMode As Boolean = True
             Dim ownEnabled As Boolean
             Dim addWinToProc As Boolean
-            Dim astyle As Integer
+            Dim actType As Integer
             Dim procWin As Integer = 0
             Dim node As XmlElement = CustomUIState.getNode(Id)
             ' A missing or non-Boolean "enabled" attribute throws, and the click is then dropped
@@ -440,10 +440,10 @@ Friend Class ConnectBase
             ' brought back to the front.
             addWinToProc = (CType(node.GetAttribute("procType"), Integer) = 48 AndAlso g_bEqualOrGreaterExcel2010)
             If addWinToProc Then procWin = m_oOperator.MyHwnd()
-            astyle = node.GetAttribute("actType")
+            actType = node.GetAttribute("actType")
             ' actType 25 opens the rules view. Every other type is sent to ButonClick, with
             ' actValue as the menu parameter.
-            If astyle = 25 Then
+            If actType = 25 Then
                 Call m_ClientEvent.ShowRules()
             Else
                 m_ClientEvent.ButonClick(CType(CType(node.GetAttribute("actValue"), Integer), ESClientEvent.CESEnum_MenuPara), tmpName, nodeType)
@@ -708,7 +708,7 @@ Friend Class ConnectBase
             ' sid is used as an index into the active workbook's Worksheets. When it is not the
             ' active sheet, the sheet name is prefixed, for example "Sheet2!B3".
             If (CType(m_oXl.ActiveSheet, Excel.Worksheet)).Index <> sid Then
-                address = (CType((CType(m_oXl.ActiveWorkbook, Excel.Workbook)).Worksheets(sid), Excel.Worksheet)).Name & "!" & address
+                address = (CType(m_oXl.ActiveWorkbook.Worksheets(sid), Excel.Worksheet)).Name & "!" & address
             End If
             GetFieldAddress = True
         Catch exp As COMException
@@ -907,7 +907,7 @@ Friend Class ConnectBase
             If node Is Nothing Then Exit Sub
             Dim nodeType As String = ResourceExternal.LoadResString(11078)
             If node.Attributes.GetNamedItem(ResourceExternal.LoadResString(11106)) IsNot Nothing Then
-                nodeType = CType(node.GetAttribute(ResourceExternal.LoadResString(11126)), String)
+                nodeType = node.GetAttribute(ResourceExternal.LoadResString(11126))
             End If
             ' nodeType falls back to a fixed resource string when the node has no type attribute.
             ' Types that match no case go to buttonClick.
@@ -1158,7 +1158,7 @@ Friend Class ConnectBase
                 closeBook(Wb.FullName, False)
             End If
 
-            CType(CType(m_oXl, Excel.Application).Application, Excel.Application).ScreenUpdating = True
+            m_oXl.Application.ScreenUpdating = True
 
         End If
 
@@ -1182,8 +1182,7 @@ Friend Class ConnectBase
             If Not NeedHookExlEvent_(True) Then Exit Sub
             ' IsPassEvent lets printing go ahead without the print-permission check.
             If m_oOperator.IsPassEvent Then Exit Sub
-            Dim st As Boolean = CustomUIState.PrintEnabled
-            If Not st Then
+            If Not CustomUIState.PrintEnabled Then
                 Cancel = True
                 ShowError(ResourceExternal.LoadResString(11544), ResourceExternal.LoadResString(11560))
                 Exit Sub
@@ -1238,7 +1237,7 @@ Friend Class ConnectBase
     Private Function NeedHookExlEvent_(ByVal hookOnlyOnCase As Boolean) As Boolean
         Try
             If _bLogined Then
-                If CustomUIState.BookType > 0 Then
+                If CustomUIState.BookType > CESEnum_BookType.BkNone Then
                     If hookOnlyOnCase AndAlso CustomUIState.BookType <> CESEnum_BookType.BkCase Then Exit Function
 
                     NeedHookExlEvent_ = True
