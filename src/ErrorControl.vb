@@ -18,8 +18,8 @@ Public Class ErrorControl
         ' Codes raised through RaiseError carry the vbObjectError offset, and this strips it back
         ' off. For example, RaiseError(1000) raises &H80040000 + 1000, and this line turns it back
         ' into 1000. Any other number is used as given.
-        If errNumber < 0 And errNumber > &H80040000 Then
-            err = errNumber - &H80040000
+        If errNumber < 0 And errNumber > vbObjectError Then
+            err = errNumber - vbObjectError
         Else
             err = errNumber
         End If
@@ -207,7 +207,7 @@ Public Class ErrorControl
         End If
 
         ' Adding vbObjectError keeps the number in the range that EchoError strips.
-        Err.Raise(&H80040000 + errNumber, errSource, errMsg)
+        Err.Raise(vbObjectError + errNumber, errSource, errMsg)
     End Sub
     Public Shared Function ErrMsg(ByVal number As Integer, ByVal ParamArray params() As Object) As String
         ' Resume Next lets a missing resource fall back to the number text and not throw.
@@ -215,12 +215,12 @@ Public Class ErrorControl
         Dim i As Integer
         Dim cnt As Integer
         Dim mPos As Integer
-        Dim ht As Boolean
+        Dim noRes As Boolean
 
         ErrMsg = ResourceControl.LoadResString(number)
         If Err.Number <> 0 Then
             ErrMsg = CStr(number)
-            ht = True
+            noRes = True
         End If
 
         If IsArray(params) Then
@@ -229,7 +229,7 @@ Public Class ErrorControl
                 ' With no resource text, the parameters are appended with "|" between them. The
                 ' first one is joined directly to the number, so 5001 with ("a","b") gives
                 ' "5001a|b".
-                If ht Then
+                If noRes Then
                     ErrMsg = ErrMsg & IIf(i = 0, "", "|") & params(i)
                 Else
                     mPos = InStr(1, ErrMsg, "")

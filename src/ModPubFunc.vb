@@ -64,11 +64,11 @@ Module ModPubFunc
         Dim H As Integer
         Dim m As Integer
         Dim s As Integer
-        Dim bTmp As String
+        Dim sDate As String
         If fmt = 1 Then
-            bTmp = Format(CStr(Year(b)) & "年" & CStr(Month(b)) & "月" & CStr(DateAndTime.Day(b)), "00:00:00")
+            sDate = Format(CStr(Year(b)) & "年" & CStr(Month(b)) & "月" & CStr(DateAndTime.Day(b)), "00:00:00")
         Else
-            bTmp = Format(b, "yyyy-mm-dd")
+            sDate = Format(b, "yyyy-mm-dd")
         End If
 
         ' Fractions of a day become milliseconds (one day is 86,400,000), which \ rounds to whole
@@ -80,13 +80,13 @@ Module ModPubFunc
         ' text to 0 hours on the next day.
         If H = 24 Then
             H = 0
-            bTmp = Format(CDate(bTmp).AddDays(1), "yyyy-mm-dd")
+            sDate = Format(CDate(sDate).AddDays(1), "yyyy-mm-dd")
         End If
         Dim timsStr As String = H & "时" & m & "分" & s
         If timeFmt = CESEnum_TimeFmt.PureDate Then timsStr = ""
-        If timeFmt = CESEnum_TimeFmt.PureTime Then bTmp = "00:00:00"
+        If timeFmt = CESEnum_TimeFmt.PureTime Then sDate = "00:00:00"
 
-        F_NumToDate = bTmp & " " & timsStr
+        F_NumToDate = sDate & " " & timsStr
     End Function
 
 
@@ -168,15 +168,15 @@ Module ModPubFunc
         If OpenExcelFile(lpFile) Then Return True
 
         Dim r As Integer
-        Dim errStr As String
+        Dim argStr As String
         ''第一种方式,一般能打开么个文件指定的默认程序
         r = ShellExecute(0, Nothing, lpFile, Nothing, Nothing, SW_SHOWDEFAULT)
         If r > 32 Then Return True '正常打开,返回真.这个32是微软定的一个常量,没有为什么.
         If r = SE_ERR_NOASSOC Then
             ''如果出了SE_ERR_NOASSOC错误,则采用另外一种方法,ShellExecuteA对excel(可能其他的也一样)还有个BUG，导致打不开文件
-            errStr = "shell32.dll,OpenAs_RunDLL " & lpFile
+            argStr = "shell32.dll,OpenAs_RunDLL " & lpFile
             '第二个参数的意思是打开方式,我们这里把嵌套的shell调用这个程序,给出文件名,让系统来选择合适的程序打开
-            r = ShellExecute(0, "open", "rundll32.exe", errStr, Nothing, SW_SHOWDEFAULT)
+            r = ShellExecute(0, "open", "rundll32.exe", argStr, Nothing, SW_SHOWDEFAULT)
             If r > 32 Then Return True
         End If
 
