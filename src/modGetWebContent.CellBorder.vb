@@ -13,16 +13,16 @@ Partial Module modGetWebContent
     ''' the function then returns Nothing.
     ''' </summary>
     Private Function f_getCellBorder(ByVal line As Border, ByRef oBordersNode As XmlElement, Optional ByRef errMsg As String = "") As String
-        Dim v As String
+        Dim sKey As String
         Dim Wt As CESBorderWeight
         Dim LS As CESLineStyle
         Dim sborder, sColor As String
-        Dim c As Object
-        Dim n As Integer
+        Dim oLineStyle As Object
+        Dim lWeight As Integer
         Dim lColor As Integer
         Dim lineNode As XmlElement
 
-        v = ""
+        sKey = ""
         Wt = CESBorderWeight.CESThin
         LS = CESLineStyle.CESContinuous
 
@@ -30,8 +30,8 @@ Partial Module modGetWebContent
         sborder = CStr(CESBorderDefs.CESBorderUnknown)
         If CInt(line.LineStyle) <> XlLineStyle.xlLineStyleNone Then
             With line
-                c = .LineStyle
-                n = CInt(.Weight)
+                oLineStyle = .LineStyle
+                lWeight = CInt(.Weight)
                 sColor = getHTMLColor(CInt(line.Color))
                 lColor = CInt(line.Color)
                 ' The default colour is blanked so it yields the same key as no colour and writes
@@ -41,12 +41,12 @@ Partial Module modGetWebContent
 
             ' The key is "style,weight,colour,". For example, style 1 and weight 2 with the
             ' default colour give "1,2,,".
-            v = v & CStr(c) & ","
-            v = v & CStr(n) & ","
-            v = v & sColor & ","
+            sKey = sKey & CStr(oLineStyle) & ","
+            sKey = sKey & CStr(lWeight) & ","
+            sKey = sKey & sColor & ","
 
-            If v <> New String("_"c, 3) Then
-                lineNode = oBordersNode.SelectSingleNode(CES_PATH_BORDER & v & "']")
+            If sKey <> New String("_"c, 3) Then
+                lineNode = oBordersNode.SelectSingleNode(CES_PATH_BORDER & sKey & "']")
                 If lineNode Is Nothing Then
                     ' A new ID is the child count plus one. It stays unique only while definitions
                     ' are appended and never removed.
@@ -55,13 +55,13 @@ Partial Module modGetWebContent
                     oBordersNode.AppendChild(lineNode)
                     With lineNode
                         .SetAttribute(CES_ATTRIBUTE_ID, sborder)
-                        .SetAttribute(CES_ATTRIBUTE_LINE_STYLE, CStr(c))
-                        .SetAttribute(CES_ATTRIBUTE_WEIGHT, CStr(n))
+                        .SetAttribute(CES_ATTRIBUTE_LINE_STYLE, CStr(oLineStyle))
+                        .SetAttribute(CES_ATTRIBUTE_WEIGHT, CStr(lWeight))
                         If sColor <> "" Then
                             .SetAttribute(CES_ATTRIBUTE_COLOR, sColor)
                             .SetAttribute(CES_ATTRIBUTE_COLOR_i, CStr(lColor))
                         End If
-                        .SetAttribute(CES_ATTRIBUTE_DEFINE, v)
+                        .SetAttribute(CES_ATTRIBUTE_DEFINE, sKey)
                     End With
                 Else
                     sborder = lineNode.GetAttribute(CES_ATTRIBUTE_ID)

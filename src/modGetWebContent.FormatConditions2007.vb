@@ -16,10 +16,10 @@ Partial Module modGetWebContent
     Private Function f_getFormatConditions2007(ByVal sheetId As Integer, ByVal c As Excel.Range, ByVal oldXlId As String, ByRef fcsAllNode As XmlElement, ByRef cssNode As XmlElement, ByRef ifstsNode As XmlElement,
                                                ByRef oTsNode As XmlElement, ByVal displaceR As Integer, ByVal displaceC As Integer,
                                                Optional ByRef errMsg As String = "") As Boolean
-        Dim oErr As Excel.Range
+        Dim oArea As Excel.Range
 
-        Dim fr As Integer
-        Dim fc As Integer
+        Dim iFldId As Integer
+        Dim iTStyle As Integer
 
         ' Only the top-left cell of a merged area is exported. Any other cell in the merge leaves
         ' without writing anything.
@@ -35,7 +35,7 @@ Partial Module modGetWebContent
 
         Dim oRo As Integer
         Dim oCo As Integer
-        Dim oFormula As String
+        Dim sAddress As String
         Dim b As XmlDocument
         Dim i As Integer
         Dim j As Integer
@@ -60,9 +60,9 @@ Partial Module modGetWebContent
 
         For i = 1 To c.FormatConditions.Count
 
-            Dim oCondition As String
+            Dim sCss As String
 
-            oCondition = ""
+            sCss = ""
 
             oFormatCondition = c.FormatConditions.Item(i)
             If Err.Number <> 0 Then
@@ -80,10 +80,10 @@ Partial Module modGetWebContent
             ' corner is row 2, column 2, giving displaceR 3 and displaceC 1.
             If oFormatCondition.AppliesTo.Areas.Count > 0 Then
                 For j = 1 To oFormatCondition.AppliesTo.Areas.Count
-                    oFormula = oFormatCondition.AppliesTo.Areas.Item(j).Address
-                    oErr = c.Worksheet.Range(oFormula)
-                    If oRo = 0 Or oRo > oErr.Row Then oRo = oErr.Row
-                    If oCo = 0 Or oCo > oErr.Column Then oCo = oErr.Column
+                    sAddress = oFormatCondition.AppliesTo.Areas.Item(j).Address
+                    oArea = c.Worksheet.Range(sAddress)
+                    If oRo = 0 Or oRo > oArea.Row Then oRo = oArea.Row
+                    If oCo = 0 Or oCo > oArea.Column Then oCo = oArea.Column
                 Next
                 displaceR = oR1 - oRo
                 displaceC = oC1 - oCo
@@ -95,20 +95,20 @@ Partial Module modGetWebContent
             oFcNode.SetAttribute("fcid", i)
             oFcNode.SetAttribute("fcs", CInt(oFormatCondition.Type).ToString())
             If oFormatCondition.Type = CESFormatConditionType.CESCellValue Then oFcNode.SetAttribute("fco", CInt(oFormatCondition.Operator).ToString())
-            Call f_getCellCss(c.MergeArea.Cells(1, 1), oCondition, cssNode, errMsg, 0, 1, oFormatCondition)
-            If oCondition <> "" Then oFcNode.SetAttribute("osl", oCondition)
+            Call f_getCellCss(c.MergeArea.Cells(1, 1), sCss, cssNode, errMsg, 0, 1, oFormatCondition)
+            If sCss <> "" Then oFcNode.SetAttribute("osl", sCss)
             If Not IsNothing(oFormatCondition.Interior) Then
-                ' The style is added to ifstsNode only for a cell inside a field (fr > 0). It is
-                ' also skipped if an entry with id fr and an ft for this rule type already exist.
-                If CellInFld(sheetId, c.Row, c.Column, fr, fc, oTsNode, 0, errMsg) = True Then
-                    If fr > 0 Then
+                ' The style is added to ifstsNode only for a cell inside a field (iFldId > 0). It is
+                ' also skipped if an entry with id iFldId and an ft for this rule type already exist.
+                If CellInFld(sheetId, c.Row, c.Column, iFldId, iTStyle, oTsNode, 0, errMsg) = True Then
+                    If iFldId > 0 Then
                         oFtNode = ifstsNode.SelectSingleNode("ft[@name=" & oFormatCondition.Type & "]")
                         b = ifstsNode.OwnerDocument
-                        oType = ifstsNode.SelectSingleNode("t[@id=" & CStr(fr) & "]")
+                        oType = ifstsNode.SelectSingleNode("t[@id=" & CStr(iFldId) & "]")
                         If oType Is Nothing Then
-                            f_getCellFormat(c, ifstsNode, fr, oFormatCondition)     '将此条件格式加入原所选存编号表
+                            f_getCellFormat(c, ifstsNode, iFldId, oFormatCondition)     '将此条件格式加入原所选存编号表
                         ElseIf oFtNode Is Nothing Then
-                            f_getCellFormat(c, ifstsNode, fr, oFormatCondition)
+                            f_getCellFormat(c, ifstsNode, iFldId, oFormatCondition)
                         End If
                     End If
                 End If
@@ -120,7 +120,7 @@ Partial Module modGetWebContent
                 If oFormatCondition.Type = CESFormatConditionType.CESExpression Then
                 ElseIf oFormatCondition.Type = CESFormatConditionType.CESTextString Then
                 Else
-                    GoTo aaa
+                    GoTo CheckFormula2
                 End If
             End If
 
@@ -139,7 +139,7 @@ Partial Module modGetWebContent
                 End If
 
             End If
-aaa:
+CheckFormula2:
 
             If oFormatCondition.Type = CESFormatConditionType.CESCellValue Then
                 ' A second formula is exported only for between and not-between operators.

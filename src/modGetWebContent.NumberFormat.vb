@@ -5,11 +5,11 @@ Imports Microsoft.Office.Interop
 Partial Module modGetWebContent
 
     ''' <summary>
-    ''' Stores the number format of c, or of oFormatConditon when one is passed, as a "format" child
+    ''' Stores the number format of c, or of oFormatCondition when one is passed, as a "format" child
     ''' of stsNode. If an entry with the same pic and picLocal already exists, only fldId is added
     ''' to it.
     ''' </summary>
-    Private Function f_getCellFormat(ByVal c As Excel.Range, ByRef stsNode As Xml.XmlElement, ByVal fldId As Integer, Optional ByVal oFormatConditon As Object = Nothing) As Boolean
+    Private Function f_getCellFormat(ByVal c As Excel.Range, ByRef stsNode As Xml.XmlElement, ByVal fldId As Integer, Optional ByVal oFormatCondition As Object = Nothing) As Boolean
         Dim oStyles As Xml.XmlElement
         Dim sFormat As String
         Dim sFormatLocal As String
@@ -27,14 +27,14 @@ Partial Module modGetWebContent
         On Error GoTo errExit
 
 
-        ' oFormatConditon is late-bound, so whatever is passed must expose NumberFormat and
+        ' oFormatCondition is late-bound, so whatever is passed must expose NumberFormat and
         ' NumberFormatLocal.
-        If oFormatConditon Is Nothing Then
+        If oFormatCondition Is Nothing Then
             sFormat = c.NumberFormat
             sFormatLocal = c.NumberFormatLocal
         Else
-            sFormat = oFormatConditon.NumberFormat
-            sFormatLocal = oFormatConditon.NumberFormatLocal
+            sFormat = oFormatCondition.NumberFormat
+            sFormatLocal = oFormatCondition.NumberFormatLocal
         End If
 
         If InStr("''", sFormat) > 0 Then

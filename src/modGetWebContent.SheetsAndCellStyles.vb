@@ -101,7 +101,7 @@ ErrHandler:
         Dim style As String
         Dim indentLevel As Integer
 
-        Dim lFontClr As Integer
+        Dim lBackColor As Integer
 
         backColorCode = ""
         borderStyle = ""
@@ -133,12 +133,12 @@ ErrHandler:
         'Test this row member
         If c.EntireRow.Hidden.Equals(True) = False AndAlso c.EntireColumn.Hidden.Equals(True) = False Then
 
-            ' A pattern of -4142 means no fill. lFontClr keeps the raw Interior.Color alongside
+            ' A pattern of -4142 means no fill. lBackColor keeps the raw Interior.Color alongside
             ' the HTML code.
-            If CInt(c.Interior.Pattern) <> -4142 Then
+            If CInt(c.Interior.Pattern) <> Excel.Constants.xlNone Then
                 'Get color code for not none fill pattern
                 backColorCode = getHTMLColor(CInt(c.Interior.Color))
-                lFontClr = c.Interior.Color
+                lBackColor = c.Interior.Color
             End If
 
 
@@ -148,17 +148,17 @@ ErrHandler:
             If useBy = 1 Then
                 'Get color code
                 If Not IsDBNull(fmtCondition.Interior.Pattern) Then
-                    If CInt(fmtCondition.Interior.Pattern) = -4142 Then
+                    If CInt(fmtCondition.Interior.Pattern) = Excel.Constants.xlNone Then
                         backColorCode = ""
                     Else
                         backColorCode = getHTMLColor(CInt(fmtCondition.Interior.Color))
-                        lFontClr = fmtCondition.Interior.Color
+                        lBackColor = fmtCondition.Interior.Color
                     End If
                 Else : If IsDBNull(fmtCondition.Interior.ColorIndex) Then
                         backColorCode = ""
                     Else
                         backColorCode = getHTMLColor(CInt(fmtCondition.Interior.Color))
-                        lFontClr = fmtCondition.Interior.Color
+                        lBackColor = fmtCondition.Interior.Color
                     End If
                 End If
             End If
@@ -302,7 +302,7 @@ ErrHandler:
                 .SetAttribute("ATTID2N8455", style)
                 If backColorCode <> "" Then
                     .SetAttribute("ATTID3N8455", backColorCode)
-                    .SetAttribute("ATTID4N8455", CStr(lFontClr))
+                    .SetAttribute("ATTID4N8455", CStr(lBackColor))
                 End If
                 If borderStyle <> "" Then .SetAttribute("ATTID5N8455", borderStyle)
                 If fontColorCode <> "" Then .SetAttribute("ATTID6N8455", fontColorCode)
@@ -398,7 +398,7 @@ ErrHandler:
             End If
 
             If Not IsDBNull(oFmtFont.Underline) Then
-                If CInt(oFmtFont.Underline) <> -4142 Then
+                If CInt(oFmtFont.Underline) <> Excel.XlUnderlineStyle.xlUnderlineStyleNone Then
                     cFontStyle = cFontStyle & E_CELL_FONTBOLD3
                 End If
             End If
@@ -433,7 +433,7 @@ ErrHandler:
                 End With
 
             Else
-                fontId = CStr(oFontNode.GetAttribute(E012_ID))
+                fontId = oFontNode.GetAttribute(E012_ID)
             End If
         End If
 
@@ -465,13 +465,13 @@ ErrHandler:
         ' -4142 is Excel's none value. A range with no edge on any side returns an empty border
         ' string.
         If CInt(oBorders(Excel.XlBordersIndex.xlEdgeTop).LineStyle) _
-        = -4142 _
+        = Excel.XlLineStyle.xlLineStyleNone _
         AndAlso CInt(oBorders(Excel.XlBordersIndex.xlEdgeBottom).LineStyle) _
-        = -4142 _
+        = Excel.XlLineStyle.xlLineStyleNone _
         AndAlso CInt(oBorders(Excel.XlBordersIndex.xlEdgeLeft).LineStyle) _
-        = -4142 _
+        = Excel.XlLineStyle.xlLineStyleNone _
         AndAlso CInt(oBorders(Excel.XlBordersIndex.xlEdgeRight).LineStyle) _
-        = -4142 _
+        = Excel.XlLineStyle.xlLineStyleNone _
         Then
             GoTo ReturnResult
         End If
@@ -480,7 +480,7 @@ Cont:
         oBorderTop = oBorders(Excel.XlBordersIndex.xlEdgeTop)
         ' A condition's edge replaces the cell's edge only where its line style is not none.
         If (useBy = 1) Then
-            If CInt(oFmtBorders.Item(CType(Excel.Constants.xlTop, Excel.XlBordersIndex)).LineStyle) <> -4142 Then
+            If CInt(oFmtBorders.Item(CType(Excel.Constants.xlTop, Excel.XlBordersIndex)).LineStyle) <> Excel.XlLineStyle.xlLineStyleNone Then
                 oBorderTop = oFmtBorders.Item(CType(Excel.Constants.xlTop, Excel.XlBordersIndex))
             End If
         End If
@@ -488,7 +488,7 @@ Cont:
 
         oBorderBottom = oBorders(Excel.XlBordersIndex.xlEdgeBottom)
         If (useBy = 1) Then
-            If CInt(oFmtBorders.Item(CType(Excel.Constants.xlBottom, Excel.XlBordersIndex)).LineStyle) <> -4142 Then
+            If CInt(oFmtBorders.Item(CType(Excel.Constants.xlBottom, Excel.XlBordersIndex)).LineStyle) <> Excel.XlLineStyle.xlLineStyleNone Then
                 oBorderBottom = oFmtBorders.Item(CType(Excel.Constants.xlBottom, Excel.XlBordersIndex))
             End If
         End If
@@ -496,14 +496,14 @@ Cont:
 
         oBorderLeft = oBorders(Excel.XlBordersIndex.xlEdgeLeft)
         If (useBy = 1) Then
-            If CInt(oFmtBorders.Item(CType(Excel.Constants.xlLeft, Excel.XlBordersIndex)).LineStyle) <> -4142 Then
+            If CInt(oFmtBorders.Item(CType(Excel.Constants.xlLeft, Excel.XlBordersIndex)).LineStyle) <> Excel.XlLineStyle.xlLineStyleNone Then
                 oBorderLeft = oFmtBorders.Item(CType(Excel.Constants.xlLeft, Excel.XlBordersIndex))
             End If
         End If
 
         oBorderRight = oBorders(Excel.XlBordersIndex.xlEdgeRight)
         If (useBy = 1) Then
-            If CInt(oFmtBorders.Item(CType(Excel.Constants.xlRight, Excel.XlBordersIndex)).LineStyle) <> -4142 Then
+            If CInt(oFmtBorders.Item(CType(Excel.Constants.xlRight, Excel.XlBordersIndex)).LineStyle) <> Excel.XlLineStyle.xlLineStyleNone Then
                 oBorderRight = oFmtBorders.Item(CType(Excel.Constants.xlRight, Excel.XlBordersIndex))
             End If
         End If

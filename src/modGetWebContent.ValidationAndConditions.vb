@@ -11,7 +11,7 @@ Partial Module modGetWebContent
         Dim oFmNode2, oFmNode3, oFmNode As Xml.XmlElement
         Dim oAllNode, oRangeNode, oValidNode As Xml.XmlElement
         Dim oRangeNodes As Xml.XmlNodeList
-        Dim s0 As String
+        Dim sFormula As String
 
         '合并范围的防错处理
         If Not IsDBNull(c.MergeCells) Then
@@ -57,12 +57,12 @@ Partial Module modGetWebContent
         oValidNode.SetAttribute(StringTable.GetString(18950), c.Validation.IMEMode)
 
         If c.Validation.Formula1 <> "" Then
-            s0 = c.Validation.Formula1
+            sFormula = c.Validation.Formula1
             ' Looks for an earlier entry with the same sheetId and the exact Formula1 text. Such
             ' an entry is only findable once its oAllNode has been appended to dvsAllNode at the
             ' end of this function.
             oFmNode = dvsAllNode.SelectSingleNode(StringTable.GetString(18960) & CStr(sheetId) & _
-                        StringTable.GetString(18994) & s0 & StringTable.GetString(19042))
+                        StringTable.GetString(18994) & sFormula & StringTable.GetString(19042))
             If oFmNode Is Nothing Then
                 oFmNode = moXML.CreateElement(StringTable.GetString(19050))
                 oValidNode.AppendChild(oFmNode)
@@ -71,7 +71,7 @@ Partial Module modGetWebContent
 
                 oFmNode2 = moXML.CreateElement(StringTable.GetString(19072))
                 oFmNode.AppendChild(oFmNode2)
-                oFmNode2.InnerText = s0
+                oFmNode2.InnerText = sFormula
 
                 oFmNode2 = moXML.CreateElement(StringTable.GetString(19082))
                 oFmNode.AppendChild(oFmNode2)
@@ -91,23 +91,23 @@ Partial Module modGetWebContent
                 End With
                 oFmNode2 = moXML.CreateElement(StringTable.GetString(19146))
                 oFmNode.AppendChild(oFmNode2)
-                If s0 <> "" Then
-                    If Left(s0, 1) = StringTable.GetString(19156) Then
-                        s0 = Mid(s0, 2)
+                If sFormula <> "" Then
+                    If Left(sFormula, 1) = StringTable.GetString(19156) Then
+                        sFormula = Mid(sFormula, 2)
                     End If
                 End If
                 ' The wrapped text is trimmed back by Mid below, which drops exactly one character
                 ' at each end. The two wrap strings must stay one character long. For example, a
                 ' wrapped text of length 6 keeps characters 2 through 5.
-                s0 = StringTable.GetString(19162) & s0 & StringTable.GetString(19168)
-                fs_getSpec(s0, oFmNode2, oFmNode3, sheetId, r, c1, errMsg, 0, 0, True)
-                ' s0 is read again after fs_getSpec. The text stored below is whatever it holds at
+                sFormula = StringTable.GetString(19162) & sFormula & StringTable.GetString(19168)
+                fs_getSpec(sFormula, oFmNode2, oFmNode3, sheetId, r, c1, errMsg, 0, 0, True)
+                ' sFormula is read again after fs_getSpec. The text stored below is whatever it holds at
                 ' this point, minus the wrap characters.
-                s0 = Mid(s0, 2, Len(s0) - 2)
+                sFormula = Mid(sFormula, 2, Len(sFormula) - 2)
 
                 oFmNode2 = moXML.CreateElement(StringTable.GetString(19174))
                 oFmNode.AppendChild(oFmNode2)
-                oFmNode2.InnerText = s0
+                oFmNode2.InnerText = sFormula
             Else
                 ' Same formula seen before: this cell is added to that entry's ranges instead of
                 ' creating a second formula node.
@@ -148,9 +148,9 @@ Partial Module modGetWebContent
 
         ' Same handling as Formula1, marked with 2 instead of 1.
         If c.Validation.Formula2 <> "" Then
-            s0 = c.Validation.Formula2
+            sFormula = c.Validation.Formula2
             oFmNode = dvsAllNode.SelectSingleNode(StringTable.GetString(19316) & CStr(sheetId) & _
-                        StringTable.GetString(19350) & s0 & StringTable.GetString(19398))
+                        StringTable.GetString(19350) & sFormula & StringTable.GetString(19398))
             If oFmNode Is Nothing Then
                 oFmNode = moXML.CreateElement(StringTable.GetString(19406))
                 oValidNode.AppendChild(oFmNode)
@@ -159,7 +159,7 @@ Partial Module modGetWebContent
 
                 oFmNode2 = moXML.CreateElement(StringTable.GetString(19428))
                 oFmNode.AppendChild(oFmNode2)
-                oFmNode2.InnerText = s0
+                oFmNode2.InnerText = sFormula
 
                 oFmNode2 = moXML.CreateElement(StringTable.GetString(19438))
                 oFmNode.AppendChild(oFmNode2)
@@ -176,18 +176,18 @@ Partial Module modGetWebContent
                 End With
                 oFmNode2 = moXML.CreateElement(StringTable.GetString(19502))
                 oFmNode.AppendChild(oFmNode2)
-                If s0 <> "" Then
-                    If Left(s0, 1) = StringTable.GetString(19512) Then
-                        s0 = Mid(s0, 2)
+                If sFormula <> "" Then
+                    If Left(sFormula, 1) = StringTable.GetString(19512) Then
+                        sFormula = Mid(sFormula, 2)
                     End If
                 End If
-                s0 = StringTable.GetString(19518) & s0 & StringTable.GetString(19524)
-                fs_getSpec(s0, oFmNode2, oFmNode3, sheetId, r, c1, errMsg, 0, 0, True)
-                s0 = Mid(s0, 2, Len(s0) - 2)
+                sFormula = StringTable.GetString(19518) & sFormula & StringTable.GetString(19524)
+                fs_getSpec(sFormula, oFmNode2, oFmNode3, sheetId, r, c1, errMsg, 0, 0, True)
+                sFormula = Mid(sFormula, 2, Len(sFormula) - 2)
 
                 oFmNode2 = moXML.CreateElement(StringTable.GetString(19530))
                 oFmNode.AppendChild(oFmNode2)
-                oFmNode2.InnerText = s0
+                oFmNode2.InnerText = sFormula
             Else
                 oFmNode2 = oFmNode.SelectSingleNode(StringTable.GetString(19542))
                 '一个数据有效性，同时应用于几个范围，就有几个 Range 节点

@@ -18,16 +18,16 @@ Partial Module modGetWebContent
 #Region "Function chinh"
     Public Function tmp_createWebContent(ByRef xml As String, ByVal sBk As String, ByVal tabs As String, Optional ByVal sPath As String = "", Optional ByRef errMsg As String = "") As Boolean
         Dim ws As Excel.Worksheet
-        Dim cCellClipboard As Excel.Range
+        Dim oCell As Excel.Range
         Dim lOldSheet As Integer
         Dim lCurrentSheet As Integer
-        Dim lsheetCount As Integer
+        Dim lTStyle As Integer
         Dim lSheetsTotal As Integer
         Dim lWsIndex As Integer
         Dim lTabSheet As Integer
         Dim i As Integer
         Dim bHasValue As Boolean
-        Dim bIsFormula As Boolean
+        Dim bInFld As Boolean
         Dim tabsx As Xml.XmlElement = Nothing
         Dim oSheets As Xml.XmlElement = Nothing
         Dim oBook As Xml.XmlElement
@@ -65,7 +65,7 @@ Partial Module modGetWebContent
         lcRow = rSel.Row
         lcCol = rSel.Column
         wc.SetAttribute(gc_ATT_VERSION, 1)
-        msAttFont = DirectCast(m_oXl.Application, Excel.Application).StandardFont
+        msAttFont = m_oXl.Application.StandardFont
         f_getSheetsAtt(oSheets, sBk, errMsg)
         wc.AppendChild(oSheets)
         oBook = moXML.CreateElement(gc_ELM_BOOK)   ' for book node 
@@ -109,26 +109,26 @@ Partial Module modGetWebContent
                     On Error GoTo ErrHand
                 Else
                     On Error GoTo ErrHand
-                    lsheetCount = n.GetAttribute(gc_ATT_SHEET)
+                    lTStyle = n.GetAttribute(gc_ATT_SHEET)
                     For Each nr As Xml.XmlElement In n.ChildNodes
                         lRow = CType(nr.GetAttribute(gc_ATT_RINDEX), Integer)
                         lCol = CType(nr.GetAttribute(gc_ATT_CINDEX), Integer)
                         ' gan css rieng cho tung cell trong vung
-                        cCellClipboard = TryCast(ws.Cells(lRow, lCol), Excel.Range)
+                        oCell = TryCast(ws.Cells(lRow, lCol), Excel.Range)
                         Dim lCopy_type = CType(nr.GetAttribute(gc_ATT_COPY_TYPE), Integer)
-                        f_getCellCss(cCellClipboard, sCellCss, oCellStyles, errMsg, lCopy_type)
+                        f_getCellCss(oCell, sCellCss, oCellStyles, errMsg, lCopy_type)
                         ' Ghi lai thuoc tinh css
                         nr.SetAttribute(gc_ATT_CSS, sCellCss)
                         ' get Format
-                        f_getCellFormat(cCellClipboard, oCellFormats, lCopy_type)
+                        f_getCellFormat(oCell, oCellFormats, lCopy_type)
                         ' tim ham
-                        If lsheetCount = 1 Then
-                            cCellClipboard = TryCast(ws.Cells(CType(nr.GetAttribute(gc_ATT_SOURCE_RINDEX), Integer), CType(nr.GetAttribute(gc_ATT_SOURCE_CINDEX), Integer)), Excel.Range)
-                            If TryCast(cCellClipboard.MergeArea.Cells(1, 1), Excel.Range).HasFormula Then
-                                f_getFormula_cell(lTabSheet, cCellClipboard, oFormulas)
+                        If lTStyle = 1 Then
+                            oCell = TryCast(ws.Cells(CType(nr.GetAttribute(gc_ATT_SOURCE_RINDEX), Integer), CType(nr.GetAttribute(gc_ATT_SOURCE_CINDEX), Integer)), Excel.Range)
+                            If TryCast(oCell.MergeArea.Cells(1, 1), Excel.Range).HasFormula Then
+                                f_getFormula_cell(lTabSheet, oCell, oFormulas)
                             End If
                         Else
-                            f_getFormula_fld(ws, nr, lsheetCount, oFormulas, errMsg)
+                            f_getFormula_fld(ws, nr, lTStyle, oFormulas, errMsg)
                         End If
                     Next
                 End If
@@ -154,38 +154,38 @@ Partial Module modGetWebContent
             ' also visited. For example, a used range C3:E5 becomes A1:E5, because the last row is
             ' 3+3-1=5 and the last column is 3+3-1=5.
             oUsed = ws.Range(ws.Cells(1, 1), ws.Cells(oUsed.Row + oUsed.Rows.Count - 1, oUsed.Column + oUsed.Columns.Count - 1))
-            For Each cCellClipboard In oUsed
-                bIsFormula = False
+            For Each oCell In oUsed
+                bInFld = False
                 bHasValue = False
-                If Not IsError(TryCast(cCellClipboard.Cells(1, 1), Excel.Range).Value) AndAlso Not TypeOf TryCast(cCellClipboard.Cells(1, 1), Excel.Range).Value Is Integer AndAlso TryCast(cCellClipboard.Cells(1, 1), Excel.Range).Value IsNot Nothing AndAlso Not IsDBNull(TryCast(cCellClipboard.Cells(1, 1), Excel.Range).Value) Then
+                If Not IsError(TryCast(oCell.Cells(1, 1), Excel.Range).Value) AndAlso Not TypeOf TryCast(oCell.Cells(1, 1), Excel.Range).Value Is Integer AndAlso TryCast(oCell.Cells(1, 1), Excel.Range).Value IsNot Nothing AndAlso Not IsDBNull(TryCast(oCell.Cells(1, 1), Excel.Range).Value) Then
                     ' A cell holding only "VL" is treated as having no value.
-                    If Trim(TryCast(cCellClipboard.Cells(1, 1), Excel.Range).Value2) <> "" AndAlso Trim(TryCast(cCellClipboard.Cells(1, 1), Excel.Range).Value2) <> "VL" Then
+                    If Trim(TryCast(oCell.Cells(1, 1), Excel.Range).Value2) <> "" AndAlso Trim(TryCast(oCell.Cells(1, 1), Excel.Range).Value2) <> "VL" Then
                         bHasValue = True
                     End If
                 End If
                 ' KHi show (Visible = True) truyen nguyen du lieu
                 ' Khi hide (Visible = False) chi truyen vung du lieu phip an cua ham, rong, merge
                 If Not ws.Visible.Equals(XlSheetVisibility.xlSheetVisible) Then
-                    If cCellClipboard.MergeCells.Equals(True) Then
-                    ElseIf TryCast(cCellClipboard.Cells(1, 1), Excel.Range).HasFormula.Equals(True) Then
+                    If oCell.MergeCells.Equals(True) Then
+                    ElseIf TryCast(oCell.Cells(1, 1), Excel.Range).HasFormula.Equals(True) Then
                     ElseIf Not bHasValue Then
-                        GoTo Next_Sheet
+                        GoTo SkipCellNode
                     End If
                 End If
-                f_createCellNode(i, cCellClipboard, oSheet, oCellStyles, _
-                                 bIsFormula, tabsx, errMsg, sCellCss)
-Next_Sheet:
-                ' bIsFormula is reset for every cell and can change only through f_createCellNode.
+                f_createCellNode(i, oCell, oSheet, oCellStyles, _
+                                 bInFld, tabsx, errMsg, sCellCss)
+SkipCellNode:
+                ' bInFld is reset for every cell and can change only through f_createCellNode.
                 ' If it is still False, the formula is recorded here.
-                If TryCast(cCellClipboard.Cells(1, 1), Excel.Range).HasFormula.Equals(True) AndAlso Not bIsFormula Then
-                    f_getFormula_cell(i, cCellClipboard, oFormulas, errMsg)
+                If TryCast(oCell.Cells(1, 1), Excel.Range).HasFormula.Equals(True) AndAlso Not bInFld Then
+                    f_getFormula_cell(i, oCell, oFormulas, errMsg)
                 End If
                 If ws.Visible = XlSheetVisibility.xlSheetVisible Then
-                    If TryCast(cCellClipboard.Cells(1, 1), Excel.Range).FormatConditions.Count > 0 Then
+                    If TryCast(oCell.Cells(1, 1), Excel.Range).FormatConditions.Count > 0 Then
                         ' For merged cells, only the top-left cell of the merge area is processed.
                         ' This keeps each merged block from producing the same conditional formats
                         ' again.
-                        If Not cCellClipboard.MergeCells.Equals(True) OrElse (cCellClipboard.Row <= cCellClipboard.MergeArea.Row AndAlso cCellClipboard.Column <= cCellClipboard.MergeArea.Column) Then
+                        If Not oCell.MergeCells.Equals(True) OrElse (oCell.Row <= oCell.MergeArea.Row AndAlso oCell.Column <= oCell.MergeArea.Column) Then
                             ' The sheet is activated so that Selection belongs to it. Offsets
                             ' passed below are measured from that sheet's selection.
                             If lWsIndex <> lCurrentSheet Then 'ActiveSheet khac Sheet seln mac dinh thi bat dau chon
@@ -199,15 +199,15 @@ Next_Sheet:
                             ' Version is a string such as "16.0" and is compared numerically.
                             ' Versions below 12 use the older conditional-format reader.
                             If CType(m_oXl.Version, Double) < 12 Then
-                                f_getFormatConditions(i, cCellClipboard, sCellCss, oFCs, oCellStyles, cCellClipboard.Row - lcRow, cCellClipboard.Column - lcCol, errMsg)
+                                f_getFormatConditions(i, oCell, sCellCss, oFCs, oCellStyles, oCell.Row - lcRow, oCell.Column - lcCol, errMsg)
                             Else
-                                f_getFormatConditions2007(i, cCellClipboard, sCellCss, oFCs, oCellStyles, oLinks, tabsx, cCellClipboard.Row - lcRow, cCellClipboard.Column - lcCol, errMsg)
+                                f_getFormatConditions2007(i, oCell, sCellCss, oFCs, oCellStyles, oLinks, tabsx, oCell.Row - lcRow, oCell.Column - lcCol, errMsg)
                             End If
                         End If
                     End If
                 End If
-                If bIsFormula Then
-                    If f_CellHasValidation(cCellClipboard) Then ' reduce size 
+                If bInFld Then
+                    If f_CellHasValidation(oCell) Then ' reduce size 
                         ' The reference style is switched to R1C1 at most once, and only from A1.
                         ' The flag makes the cleanup restore A1 only when this function changed
                         ' it.
@@ -215,12 +215,12 @@ Next_Sheet:
                             m_oXl.ReferenceStyle = XlReferenceStyle.xlR1C1
                             bRefStyleChanged = True
                         End If
-                        f_getDataValidation(i, cCellClipboard, oValidations)
+                        f_getDataValidation(i, oCell, oValidations)
                     End If
                 End If
             Next
         Next
-        cCellClipboard = Nothing
+        oCell = Nothing
         f_GetCharts(oCharts, sBk, errMsg)
         f_GetPics(oPics, sBk, sPath, errMsg)
         If oFormulas.HasChildNodes Then
@@ -239,8 +239,8 @@ L0:
         ' Khoi phuc vung chon
         If rSel.Address <> TryCast(m_oXl.Selection, Excel.Range).Address Then rSel.Select()
 
-        If cCellClipboard IsNot Nothing Then
-            cCellClipboard = Nothing
+        If oCell IsNot Nothing Then
+            oCell = Nothing
         End If
         ws = Nothing
         tabsx = Nothing
@@ -258,10 +258,10 @@ ErrHand:
         tmp_createWebContent = False
         xml = ""
         sErr = "Error : "
-        If cCellClipboard IsNot Nothing Then
+        If oCell IsNot Nothing Then
             ' The address is forced to A1 style because the reference style may still be R1C1 at
             ' this point.
-            sErr = sErr & cCellClipboard.Address(ReferenceStyle:=XlReferenceStyle.xlA1)
+            sErr = sErr & oCell.Address(ReferenceStyle:=XlReferenceStyle.xlA1)
         End If
         errMsg = sErr & Err.Description
         ' After an error the function returns False with empty xml. The same restore steps run as
