@@ -21,8 +21,8 @@ Friend Class VB6
         Friend Const t_c As String = "tc"
         Friend Const row1 As String = "r1"
         Friend Const row2 As String = "r2"
-        Friend Const c21 As String = "c1"
-        Friend Const c22 As String = "c2"
+        Friend Const col1 As String = "c1"
+        Friend Const col2 As String = "c2"
         Friend Const iSheetNo As String = "si"
         Friend Const viewid As String = "viewid"
         Friend Const strCell As String = "cell"
@@ -46,7 +46,7 @@ Friend Class VB6
     End Class
 
     Friend Class XML_CHR
-        Friend Const STR022 As String = "General Number"
+        Friend Const STR_GeneralNumber As String = "General Number"
         Friend Const STR_R_BRAC2 As String = "']"
         Friend Const STR_AT As String = "@"
         Friend Const STR_MS As String = "-"

@@ -50,8 +50,8 @@ Module modCalFormulaDeep
             ids &= "," & scTag
         End If
 
-        Dim lSt As Integer
-        Dim [lEt] As Integer
+        Dim lStartTab As Integer
+        Dim lEndTab As Integer
         Dim iSt As Integer
         Dim iEt As Integer
         Dim lTabs As Integer
@@ -63,15 +63,15 @@ Module modCalFormulaDeep
         ' Every child of rcNode must be an element. Any other node type fails the loop's cast and
         ' goes to the error handler.
         For Each oSect In rcNode.ChildNodes
-            lSt = CInt(oSect.GetAttribute("stab"))
+            lStartTab = CInt(oSect.GetAttribute("stab"))
             iSt = CInt(oSect.GetAttribute("ctrlsi"))
-            [lEt] = CInt(oSect.GetAttribute("etab"))
+            lEndTab = CInt(oSect.GetAttribute("etab"))
             iEt = CInt(oSect.GetAttribute("ctrlei"))
             iTabs = CInt(oSect.GetAttribute("tabs"))
 
             ' For runs zero times when the start is greater than the end, so a section written in
             ' reverse contributes nothing on this pass.
-            For lTabs = lSt To [lEt]
+            For lTabs = lStartTab To lEndTab
                 For i = iSt To iEt
                     '计算单元格公式
                     '读取小于该单元格的公式if中最大行深则该单元格行深=最大行深+1
@@ -128,27 +128,27 @@ Module modCalFormulaDeep
             flag = "ctrlsi"
         End If
         If flag <> "" Then
-            ' sld keeps the forward depth so the reverse result can be compared with it.
-            Dim sld As Integer = sd
+            ' iForwardDepth keeps the forward depth so the reverse result can be compared with it.
+            Dim iForwardDepth As Integer = sd
             '先清除原值
             sd = 0
             depth = 0
-            Dim sRc1 As Integer
+            Dim iShift As Integer
             rcNode.SetAttribute("reverse", -1)
             For Each oSect In rcNode.ChildNodes
-                lSt = CInt(oSect.GetAttribute("stab"))
+                lStartTab = CInt(oSect.GetAttribute("stab"))
                 iSt = CInt(oSect.GetAttribute("ctrlsi"))
-                [lEt] = CInt(oSect.GetAttribute("etab"))
+                lEndTab = CInt(oSect.GetAttribute("etab"))
                 iEt = CInt(oSect.GetAttribute("ctrlei"))
                 iTabs = CInt(oSect.GetAttribute("tabs"))
                 If flag = "stab" Then
                     '反序标从etab重新开始=0
                     If oSect.Attributes.GetNamedItem("stabsf") IsNot Nothing Then
                         If CInt(oSect.GetAttribute("stab")) > CInt(oSect.GetAttribute("etab")) Then
-                            lSt += 1
+                            lStartTab += 1
                         End If
                         If CInt(oSect.GetAttribute("ctrlsi")) > CInt(oSect.GetAttribute("ctrlei")) Then
-                            [lEt] += 1
+                            lEndTab += 1
                         End If
                     End If
                 Else
@@ -161,7 +161,7 @@ Module modCalFormulaDeep
                         End If
                     End If
                 End If
-                For lTabs = lSt To [lEt]
+                For lTabs = lStartTab To lEndTab
                     For i = iSt To iEt
                         '计算单元格公式
                         '读取小于该单元格的公式if中最大行深则该单元格行深=最大行深+1
@@ -199,12 +199,12 @@ Module modCalFormulaDeep
             sd = sd + depth + 1
             ' csft is the reverse depth minus the forward depth. Forward 4 and reverse 6 give 2. A
             ' negative result, such as reverse 2, is stored as 0 and marked with isf3.
-            sRc1 = sd - sld
-            If sRc1 < 0 Then
+            iShift = sd - iForwardDepth
+            If iShift < 0 Then
                 rcNode.SetAttribute("csft", 0)
                 rcNode.SetAttribute("isf3", 1)
             Else
-                rcNode.SetAttribute("csft", sRc1)
+                rcNode.SetAttribute("csft", iShift)
             End If
         End If
 

@@ -36,15 +36,15 @@ Partial Module modGetWebContent
         s1 = Left(s, i - 1)
         s2 = Mid(s, i)
 
-        Dim s1_2, s2_2 As String
-        s1_2 = Mid$(s1, 2)
-        s2_2 = Mid$(s2, 2)
+        Dim sRowPart, sColPart As String
+        sRowPart = Mid$(s1, 2)
+        sColPart = Mid$(s2, 2)
 
         ' The limits are the sheet's full row and column counts, read from the first cell.
-        If Not getRCNo(s1_2, r, TryCast(m_oXl.Cells(1, 1), Excel.Range).EntireColumn.Rows.Count) Then Exit Function
-        If Not getRCNo(s2_2, c, TryCast(m_oXl.Cells(1, 1), Excel.Range).EntireRow.Columns.Count) Then Exit Function
-        Area.rtext = s1_2
-        Area.ctext = s2_2
+        If Not getRCNo(sRowPart, r, TryCast(m_oXl.Cells(1, 1), Excel.Range).EntireColumn.Rows.Count) Then Exit Function
+        If Not getRCNo(sColPart, c, TryCast(m_oXl.Cells(1, 1), Excel.Range).EntireRow.Columns.Count) Then Exit Function
+        Area.rtext = sRowPart
+        Area.ctext = sColPart
 
         Area.r = r
         Area.c = c
@@ -112,13 +112,13 @@ Err:
         If Len_s = 0 Then Exit Function
 
         Dim strCol As String = ""
-        Dim AreaC As String = ""
+        Dim strRow As String = ""
         ' Letters before the first digit name the column, and everything from that digit on is the
         ' row. Without a digit the row text stays empty and the call fails.
         For i = 1 To Len_s
             s1 = Mid$(s, i, 1)
             If IsNumeric(s1) Then
-                AreaC = Mid$(s, i)
+                strRow = Mid$(s, i)
                 Exit For
             End If
             strCol = strCol & s1
@@ -126,11 +126,11 @@ Err:
 
         'resolve the area of rows
         Dim area_r As Integer = 0
-        If Trim(AreaC) = "" Then Exit Function
-        If Not IsNumeric(AreaC) Then Exit Function
-        If InStr(AreaC, ".") <> 0 Then Exit Function
-        If CLng(AreaC) < 1 Or CLng(AreaC) > TryCast(m_oXl.Cells(1, 1), Excel.Range).EntireColumn.Rows.Count Then Exit Function
-        area_r = CLng(AreaC)
+        If Trim(strRow) = "" Then Exit Function
+        If Not IsNumeric(strRow) Then Exit Function
+        If InStr(strRow, ".") <> 0 Then Exit Function
+        If CLng(strRow) < 1 Or CLng(strRow) > TryCast(m_oXl.Cells(1, 1), Excel.Range).EntireColumn.Rows.Count Then Exit Function
+        area_r = CLng(strRow)
         If area_r > TryCast(m_oXl.Cells(1, 1), Excel.Range).EntireColumn.Rows.Count Then Exit Function
 
         'resolve the area of columns

@@ -154,7 +154,7 @@ Partial Module modGetWebContent
                     End If
                     ' The displayed text is stored only when it differs from the raw value, e.g.
                     ' "1,234.50" shown for 1234.5.
-                    If CStr(xlsR.Text).ToString <> xlsR.Value2.ToString Then
+                    If CStr(xlsR.Text) <> xlsR.Value2.ToString Then
                         xe.InnerText = xlsR.Text
                     End If
                     xlsR = Nothing

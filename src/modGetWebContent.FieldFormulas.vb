@@ -129,9 +129,9 @@ errH:
     End Function
 
     Private Function fs_mergeRc(ByVal rcNode As XmlElement, ByVal c As Excel.Range, ByVal flag As String) As Boolean
-        Dim rc As Integer
-        Dim fc As Boolean
-        fc = False
+        Dim iAddLen As Integer
+        Dim bMerged As Boolean
+        bMerged = False
         If rcNode Is Nothing Then Exit Function
         If flag = "true" Then flag = "r" Else flag = "c"
         Dim r As Integer
@@ -144,51 +144,51 @@ errH:
             ' Merges only when the new cells start one step after the stored end. For example,
             ' end 5 and a new range at row 6 spanning 2 rows give an end of 7.
             If c.Row = r + 1 Then
-                fc = True
-                rc = c.Rows.Count
+                bMerged = True
+                iAddLen = c.Rows.Count
             End If
         Else
             If c.Column = r + 1 Then
-                fc = True
-                rc = c.Columns.Count
+                bMerged = True
+                iAddLen = c.Columns.Count
             End If
         End If
-        If Not fc Then GoTo exitH
+        If Not bMerged Then GoTo exitH
         ' Adjacency alone is not enough; the second check must also pass before anything is
         ' changed.
-        fc = fs_mergeRc_chkByPara(rcNode, c, flag)
-        If Not fc Then GoTo exitH
-        r = r + rc
+        bMerged = fs_mergeRc_chkByPara(rcNode, c, flag)
+        If Not bMerged Then GoTo exitH
+        r = r + iAddLen
         Dim n As XmlElement
         Dim cn As XmlElement
         rcNode.SetAttribute(flag & "2", r)
         For Each cn In rcNode.ChildNodes
             n = CType(rcNode.ParentNode.ParentNode.SelectSingleNode("ccs[@si='" & cn.GetAttribute("si") & "']"), XmlElement)
             'r2 = csize 的情况
-            Dim p_2 As String, ccz_2 As String
-            p_2 = n.GetAttribute(flag & "2")
-            ccz_2 = n.GetAttribute(flag & "Z")
+            Dim sCcsEnd As String, sCcsZ As String
+            sCcsEnd = n.GetAttribute(flag & "2")
+            sCcsZ = n.GetAttribute(flag & "Z")
             ' When the ccs end is relative (prefix "c" or "r", or "csize"), the child's end shifts
             ' by the added length. Otherwise the child keeps its own end.
-            If Left(p_2, 1) = "c" Or Left(p_2, 1) = "r" Or p_2 = "csize" Then
+            If Left(sCcsEnd, 1) = "c" Or Left(sCcsEnd, 1) = "r" Or sCcsEnd = "csize" Then
                 If Not cn.Attributes.GetNamedItem(flag & "1") Is Nothing Then
                     r = CInt(cn.GetAttribute(flag & "1"))
                 Else
                     r = CInt(cn.GetAttribute(flag & "2"))
                 End If
-                r = r + rc
+                r = r + iAddLen
             Else
                 r = CInt(cn.GetAttribute(flag & "2"))
             End If
             cn.SetAttribute(flag & "2", r)
-            If Left(ccz_2, 1) = "c" Or Left(ccz_2, 1) = "r" Or ccz_2 = "csize" Then
+            If Left(sCcsZ, 1) = "c" Or Left(sCcsZ, 1) = "r" Or sCcsZ = "csize" Then
                 If Not cn.Attributes.GetNamedItem(flag & "1") Is Nothing Then
                     r = CInt(cn.GetAttribute(flag & "1"))
                 Else
                     r = CInt(cn.GetAttribute(flag & "2"))
                 End If
-                r = r + rc
-            ElseIf ccz_2 = "" Then
+                r = r + iAddLen
+            ElseIf sCcsZ = "" Then
                 r = CInt(cn.GetAttribute(flag & "Z"))
             Else
                 r = CInt(cn.GetAttribute(flag & "Z"))
@@ -200,7 +200,7 @@ errH:
             cn.SetAttribute(flag & "Z", r)
         Next
 exitH:
-        Return fc
+        Return bMerged
     End Function
 
 

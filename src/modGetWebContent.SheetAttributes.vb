@@ -11,21 +11,21 @@ Partial Module modGetWebContent
     '比较当前列与指定列之间的内容是否有不一致的地方
     Private Function fs_mergeRc_chkByPara(ByVal rcNode As Xml.XmlElement, ByVal c As Microsoft.Office.Interop.Excel.Range, ByVal flag As String) As Boolean
 
-        Dim nb1 As Xml.XmlElement
-        Dim n11 As Xml.XmlElement
-        Dim b1 As Boolean
-        Dim n2 As Boolean
+        Dim oPartNode As Xml.XmlElement
+        Dim oObjNode As Xml.XmlElement
+        Dim bPlainCell As Boolean
+        Dim bPlainRange As Boolean
         Dim r2 As Integer
-        Dim c21 As Integer
-        Dim r1 As Integer
         Dim c1 As Integer
+        Dim r1 As Integer
+        Dim c2 As Integer
         Dim iRow As Integer
         Dim iCol As Integer
         Dim iSheetNo As Integer
         Dim rowDt As Integer
         Dim colDt As Integer
         Dim cell As String
-        Dim si As Excel.Worksheet
+        Dim sh As Excel.Worksheet
         Dim cRange As Excel.Range
         Dim ccell As String
         Dim sRange As String
@@ -37,44 +37,44 @@ Partial Module modGetWebContent
         ' rowDt or colDt is the offset from the first part to cell c. For example, row1 = 5 and
         ' c.Row = 12 give rowDt = 7, so row 5 is compared with row 12.
         r1 = CInt(rcNode.GetAttribute(VB6.XML_ATT.row1))
-        c21 = CInt(rcNode.GetAttribute(VB6.XML_ATT.c21))
+        c1 = CInt(rcNode.GetAttribute(VB6.XML_ATT.col1))
         If flag = VB6.XML_ATT.f_c Then
             rowDt = c.Row - r1
         Else
-            colDt = c.Column - c21
+            colDt = c.Column - c1
         End If
         '检验是否因为页面设置而连接起来的,是则不拆分表格
-        For Each nb1 In rcNode.ChildNodes
-            r1 = CInt(nb1.GetAttribute(VB6.XML_ATT.row1))
-            r2 = CInt(nb1.GetAttribute(VB6.XML_ATT.row2))
-            c21 = CInt(nb1.GetAttribute(VB6.XML_ATT.c21))
-            c1 = CInt(nb1.GetAttribute(VB6.XML_ATT.c22))
-            iSheetNo = CInt(nb1.GetAttribute(VB6.XML_ATT.iSheetNo))
+        For Each oPartNode In rcNode.ChildNodes
+            r1 = CInt(oPartNode.GetAttribute(VB6.XML_ATT.row1))
+            r2 = CInt(oPartNode.GetAttribute(VB6.XML_ATT.row2))
+            c1 = CInt(oPartNode.GetAttribute(VB6.XML_ATT.col1))
+            c2 = CInt(oPartNode.GetAttribute(VB6.XML_ATT.col2))
+            iSheetNo = CInt(oPartNode.GetAttribute(VB6.XML_ATT.iSheetNo))
             ' Sheets are taken by position in the active workbook, so iSheetNo is an index.
-            si = c.Application.ActiveWorkbook.Sheets(iSheetNo)
+            sh = c.Application.ActiveWorkbook.Sheets(iSheetNo)
 
-            n11 = rcNode.ParentNode.ParentNode.SelectSingleNode(VB6.XML_PATH.Sheet & nb1.GetAttribute(VB6.XML_ATT.viewid) & VB6.XML_PATH.Obj)
-            ccell = n11.GetAttribute(flag & VB6.XML_ATT.strCell)
-            sRange = n11.GetAttribute(flag & VB6.XML_ATT.range)
+            oObjNode = rcNode.ParentNode.ParentNode.SelectSingleNode(VB6.XML_PATH.Sheet & oPartNode.GetAttribute(VB6.XML_ATT.viewid) & VB6.XML_PATH.Obj)
+            ccell = oObjNode.GetAttribute(flag & VB6.XML_ATT.strCell)
+            sRange = oObjNode.GetAttribute(flag & VB6.XML_ATT.range)
 
-            b1 = True
-            n2 = True
+            bPlainCell = True
+            bPlainRange = True
 
-            ' b1 and n2 turn False when the cell or range attribute of the view's object starts
-            ' with one of these marker characters or equals the given marker.
-            If Left(ccell, 1) = VB6.XML_CHR.STR_AT Or Left(ccell, 1) = VB6.XML_CHR.STR_MS Or ccell = VB6.XML_CHR.STR_Rc Then b1 = False
-            If Left(sRange, 1) = VB6.XML_CHR.STR_MS Or Left(sRange, 1) = VB6.XML_CHR.STR_AT Or sRange = VB6.XML_CHR.STR_SupRg Then n2 = False
+            ' bPlainCell and bPlainRange turn False when the cell or range attribute of the view's
+            ' object starts with one of these marker characters or equals the given marker.
+            If Left(ccell, 1) = VB6.XML_CHR.STR_AT Or Left(ccell, 1) = VB6.XML_CHR.STR_MS Or ccell = VB6.XML_CHR.STR_Rc Then bPlainCell = False
+            If Left(sRange, 1) = VB6.XML_CHR.STR_MS Or Left(sRange, 1) = VB6.XML_CHR.STR_AT Or sRange = VB6.XML_CHR.STR_SupRg Then bPlainRange = False
 
-            If b1 = True And n2 = True Then
+            If bPlainCell = True And bPlainRange = True Then
                 '非表格
-            ElseIf (flag = VB6.XML_ATT.f_c And r1 = r2) Or (flag = VB6.XML_ATT.f_r And c21 = c1) Then
+            ElseIf (flag = VB6.XML_ATT.f_c And r1 = r2) Or (flag = VB6.XML_ATT.f_r And c1 = c2) Then
                 For iRow = r1 To r2
-                    For iCol = c21 To c1
+                    For iCol = c1 To c2
                         cell = ""
                         sRange = ""
                         ' MergeArea makes a merged block read as one unit. HasFormula is DBNull
                         ' when that block mixes formula and non-formula cells.
-                        cRange = TryCast(si.Cells(iRow, iCol), Excel.Range).MergeArea
+                        cRange = TryCast(sh.Cells(iRow, iCol), Excel.Range).MergeArea
                         If IsDBNull(cRange.HasFormula) OrElse CBool(cRange.HasFormula) Then
                             If Not IsDBNull(cRange.MergeCells) Then
                                 If Not CBool(cRange.MergeCells) Then
@@ -100,7 +100,7 @@ Partial Module modGetWebContent
                         End If
 t_Next:
                         If flag = VB6.XML_ATT.f_c Then
-                            cRange = TryCast(si.Cells(iRow + rowDt, iCol), Excel.Range).MergeArea
+                            cRange = TryCast(sh.Cells(iRow + rowDt, iCol), Excel.Range).MergeArea
                             ' This uses the same rule as the source side: read only when not
                             ' merged or at the block's top-left cell, since a merge area never
                             ' starts after its own cell.
@@ -114,7 +114,7 @@ t_Next:
                                 End Try
                             End If
                         Else
-                            cRange = TryCast(si.Cells(iRow, iCol + colDt), Excel.Range).MergeArea
+                            cRange = TryCast(sh.Cells(iRow, iCol + colDt), Excel.Range).MergeArea
                             If IsDBNull(cRange.HasFormula) OrElse CBool(cRange.HasFormula) Then
                                 If Not cRange.MergeCells.Equals(True) OrElse (iRow <= cRange.Row AndAlso iCol + colDt <= cRange.Column) Then
                                     Try
@@ -133,36 +133,36 @@ t_Next:
                     Next
                 Next
             Else
-                If b1 = False Then
+                If bPlainCell = False Then
                     If flag = VB6.XML_ATT.f_c Then
                         ' This checks from row1 up to the row before c. For example, row1 = 5 and
                         ' rowDt = 7 give rows 5 to 11.
                         r2 = r1 + rowDt - 1
                     Else
-                        c1 = c21 + colDt - 1
+                        c2 = c1 + colDt - 1
                     End If
                     For iRow = r1 To r2
-                        For iCol = c21 To c1
-                            cRange = TryCast(si.Cells(iRow, iCol), Excel.Range).MergeArea
+                        For iCol = c1 To c2
+                            cRange = TryCast(sh.Cells(iRow, iCol), Excel.Range).MergeArea
                             ' A block mixing formula and non-formula cells stops the merge.
                             If IsDBNull(cRange.HasFormula) Then
                                 Exit Function
                             End If
                         Next
                     Next
-                ElseIf n2 = False Then
+                ElseIf bPlainRange = False Then
                     If flag = VB6.XML_ATT.f_c Then
                         ' This checks from the part's last row through rowDt rows further. For
                         ' example, row2 = 10 and rowDt = 7 give rows 10 to 17.
                         r1 = r2
                         r2 = r2 + rowDt
                     Else
-                        c21 = c1
-                        c1 = c1 + colDt
+                        c1 = c2
+                        c2 = c2 + colDt
                     End If
                     For iRow = r1 To r2
-                        For iCol = c21 To c1
-                            cRange = TryCast(si.Cells(iRow, iCol), Excel.Range).MergeArea
+                        For iCol = c1 To c2
+                            cRange = TryCast(sh.Cells(iRow, iCol), Excel.Range).MergeArea
                             If IsDBNull(cRange.HasFormula) Then
                                 Exit Function
                             End If
@@ -236,34 +236,34 @@ ErrF:
         Dim lRowHeight As Double
         Dim MaxRows As Integer 'UsedRange中的行数
         Dim lr As Integer 'UsedRange中的行
-        Dim s As Excel.Range
+        Dim rg As Excel.Range
         Dim eAnchorNode As Xml.XmlElement
         Dim eRowNode As Xml.XmlElement
         Dim oChildNode As Xml.XmlElement
-        s = sh.UsedRange
-        MaxRows = s.Rows.Count
+        rg = sh.UsedRange
+        MaxRows = rg.Rows.Count
         If MaxRows = 0 Then Exit Sub
         ' The range is widened to start at row 1, so rows above the used range are measured too.
         ' For example, used rows 4 to 9 give rows 1 to 9.
-        s = sh.Range(sh.Rows.Item(1), sh.Rows.Item(TryCast(s.Rows.Item(MaxRows), Excel.Range).EntireRow.Row))
-        MaxRows = s.Rows.Count
+        rg = sh.Range(sh.Rows.Item(1), sh.Rows.Item(TryCast(rg.Rows.Item(MaxRows), Excel.Range).EntireRow.Row))
+        MaxRows = rg.Rows.Count
         eAnchorNode = oXml.CreateElement(VB6.XML_PATH.RowsSh)
         oAttNode.AppendChild(eAnchorNode)
         For lr = 1 To MaxRows
             ishowRowsAtt = False
-            lRow = CType(s.Rows.Item(lr), Excel.Range).EntireRow.Row
+            lRow = CType(rg.Rows.Item(lr), Excel.Range).EntireRow.Row
             ' Hidden rows count as height 0 and are always written.
-            If CBool(CType(s.Rows.Item(lr), Excel.Range).EntireRow.Hidden) Then
+            If CBool(CType(rg.Rows.Item(lr), Excel.Range).EntireRow.Hidden) Then
                 lRowHeight = 0
             Else
-                lRowHeight = CType(s.Rows.Item(lr), Excel.Range).Height
+                lRowHeight = CType(rg.Rows.Item(lr), Excel.Range).Height
             End If
             '当行高不是标准行高或为0时才增加属性
             If lRowHeight <> lStandardHeight Or lRowHeight = 0 Then
                 ' Rows are grouped by height, one node per distinct height, holding runs of
-                ' consecutive rows. The lookup compares the height formatted with STR022 against
-                ' the ht text written by CStr.
-                oChildNode = eAnchorNode.SelectSingleNode(VB6.XML_PATH.RowsSh_Anchor & Format(lRowHeight, VB6.XML_CHR.STR022) & VB6.XML_CHR.STR_R_BRAC2)
+                ' consecutive rows. The lookup compares the height formatted with STR_GeneralNumber
+                ' against the ht text written by CStr.
+                oChildNode = eAnchorNode.SelectSingleNode(VB6.XML_PATH.RowsSh_Anchor & Format(lRowHeight, VB6.XML_CHR.STR_GeneralNumber) & VB6.XML_CHR.STR_R_BRAC2)
                 If oChildNode Is Nothing Then
                     oChildNode = oXml.CreateElement(VB6.XML_PATH.RowSh)
                     eAnchorNode.AppendChild(oChildNode)
@@ -304,38 +304,38 @@ ErrF:
         Dim ishowColsAtt As Boolean
         Dim lColNo As Integer
         Dim lColWidth As Double
-        Dim MaxErowIndex As Integer
-        Dim s As Excel.Range
+        Dim MaxCols As Integer
+        Dim rg As Excel.Range
         Dim eAnchorNode As Xml.XmlElement
         Dim eColNode As Xml.XmlElement
         Dim oChildNode As Xml.XmlElement
 
-        Dim lEr As Integer
-        s = sh.UsedRange
-        MaxErowIndex = s.Columns.Count
+        Dim lc As Integer
+        rg = sh.UsedRange
+        MaxCols = rg.Columns.Count
         eAnchorNode = oXml.CreateElement(VB6.XML_PATH.ColsSh)
         oAttNode.AppendChild(eAnchorNode)
         ' Unlike the rows node, the columns node is appended before this check, so it exists even
         ' when no column is measured.
-        If MaxErowIndex = 0 Then Exit Sub
+        If MaxCols = 0 Then Exit Sub
         ' The range is widened to start at column 1, so columns left of the used range are
         ' measured too.
-        s = sh.Range(sh.Columns.Item(1),
-        sh.Columns.Item(TryCast(s.Columns.Item(MaxErowIndex), Excel.Range).EntireColumn.Column))
-        MaxErowIndex = s.Columns.Count
+        rg = sh.Range(sh.Columns.Item(1),
+        sh.Columns.Item(TryCast(rg.Columns.Item(MaxCols), Excel.Range).EntireColumn.Column))
+        MaxCols = rg.Columns.Count
 
-        For lEr = 1 To MaxErowIndex
+        For lc = 1 To MaxCols
             ishowColsAtt = False
-            lColNo = CType(s.Columns.Item(lEr), Excel.Range).EntireColumn.Column
+            lColNo = CType(rg.Columns.Item(lc), Excel.Range).EntireColumn.Column
             ' Hidden columns count as width 0 and are always written.
-            If CBool(CType(s.Columns.Item(lEr), Excel.Range).EntireColumn.Hidden) Then
+            If CBool(CType(rg.Columns.Item(lc), Excel.Range).EntireColumn.Hidden) Then
                 lColWidth = 0
             Else
-                lColWidth = TryCast(s.Columns.Item(lEr), Excel.Range).EntireColumn.Width
+                lColWidth = TryCast(rg.Columns.Item(lc), Excel.Range).EntireColumn.Width
             End If
             '当列宽不是标准列宽或为0时才增加属性
             If lColWidth <> lStandardWidth Or lColWidth = 0 Then
-                oChildNode = TryCast(eAnchorNode.SelectSingleNode(VB6.XML_PATH.ColsSh_Anchor & Format(lColWidth, VB6.XML_CHR.STR022) & VB6.XML_CHR.STR_R_BRAC2), Xml.XmlElement)
+                oChildNode = TryCast(eAnchorNode.SelectSingleNode(VB6.XML_PATH.ColsSh_Anchor & Format(lColWidth, VB6.XML_CHR.STR_GeneralNumber) & VB6.XML_CHR.STR_R_BRAC2), Xml.XmlElement)
 
                 If oChildNode Is Nothing Then
                     oChildNode = oXml.CreateElement(VB6.XML_PATH.ColSh)
