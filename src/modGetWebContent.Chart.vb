@@ -368,8 +368,8 @@ Partial Module modGetWebContent
         Dim oThisChart As Chart
         Dim oSeriesColl As XmlElement
         Dim oSeries As Series
-        Dim Series_Number As Integer
-        Dim oTextNode As XmlElement
+        Dim iSeriesCount As Integer
+        Dim oSeriesNode As XmlElement
         Dim oAxesNode As XmlElement
         Dim oOptionNode As XmlElement
         Dim i As Integer, tmpMaxDataLabelHeight As Integer
@@ -399,18 +399,18 @@ Partial Module modGetWebContent
             '------------------Get Series Info-----------------------
             oSeriesColl = moXML.CreateElement(_series_47)
             .AppendChild(oSeriesColl)
-            Series_Number = oThisChart.SeriesCollection.Count
+            iSeriesCount = oThisChart.SeriesCollection.Count
             ' Series are numbered from 1 in the Excel series collection.
-            For i = 1 To Series_Number
+            For i = 1 To iSeriesCount
                 oSeries = oThisChart.SeriesCollection(i)
-                oTextNode = moXML.CreateElement(_oneseries_48)
-                oSeriesColl.AppendChild(oTextNode)
+                oSeriesNode = moXML.CreateElement(_oneseries_48)
+                oSeriesColl.AppendChild(oSeriesNode)
                 ' The series must be appended and filled before its datalabels child is read
                 ' below.
-                f_GetChart_Series2Xml(oSeries, oTextNode, sBk, errMsg)
+                f_GetChart_Series2Xml(oSeries, oSeriesNode, sBk, errMsg)
 
                 ')Get the Biggest [datelabel] height
-                dataLabel = oTextNode.SelectSingleNode(_datalabels_86)
+                dataLabel = oSeriesNode.SelectSingleNode(_datalabels_86)
                 If Not dataLabel Is Nothing Then
                     ' Keeps the larger of left minus right and top minus bottom across all series.
                     ' Example: left 40, right 12 gives 28; top 30, bottom 22 gives 8; 28 is kept.

@@ -38,16 +38,16 @@ Partial Module modGetWebContent
                 ' attribute absent.
                 Select Case .Legend.Position
                     Case Excel.XlLegendPosition.xlLegendPositionCorner     '   位于图形一角的图例
-                        legendNode.SetAttribute(AN_Location, CInt(1))
+                        legendNode.SetAttribute(AN_Location, 1)
                     Case Excel.XlLegendPosition.xlLegendPositionBottom   '   指定图例位于图表的底部
-                        legendNode.SetAttribute(AN_Location, CInt(2))
+                        legendNode.SetAttribute(AN_Location, 2)
                     Case Excel.XlLegendPosition.xlLegendPositionLeft   '   图例位于图表的左部
-                        legendNode.SetAttribute(AN_Location, CInt(3))
+                        legendNode.SetAttribute(AN_Location, 3)
                     Case Excel.XlLegendPosition.xlLegendPositionRight   '   图例位于图表的右部
-                        legendNode.SetAttribute(AN_Location, CInt(4))
+                        legendNode.SetAttribute(AN_Location, 4)
                 End Select
             Else
-                legendNode.SetAttribute(AN_Visible, CInt(0))
+                legendNode.SetAttribute(AN_Visible, 0)
             End If
 
             '设置图例的文字属性
@@ -57,7 +57,7 @@ Partial Module modGetWebContent
         '数据表是否显示
         If thisChart.HasDataTable = True Then
             ' Only written when true, so an absent attribute means no data table.
-            ParentNode.SetAttribute(AN_ShowDataTable, CInt(1))
+            ParentNode.SetAttribute(AN_ShowDataTable, 1)
         End If
     End Sub
 
@@ -131,21 +131,21 @@ Partial Module modGetWebContent
             '图表的第一扇形的角度。可设置为0 到 360 之间的任意值。
             ChartGroupNode.SetAttribute(AN_FirstSliceAngle, .FirstSliceAngle)
             '图形是否有3D效果
-            ChartGroupNode.SetAttribute(AN_Has3DShading, IIf(.Has3DShading = True, CInt(1), CInt(0)))
+            ChartGroupNode.SetAttribute(AN_Has3DShading, IIf(.Has3DShading = True, 1, 0))
             '垂线是否可见，（仅折线图、面积图可见）
-            ChartGroupNode.SetAttribute(AN_HasDropLines, IIf(.HasDropLines = True, CInt(1), CInt(0)))
+            ChartGroupNode.SetAttribute(AN_HasDropLines, IIf(.HasDropLines = True, 1, 0))
             '最高-最低连接线是否可见
-            ChartGroupNode.SetAttribute(AN_HasHiLoLines, IIf(.HasHiLoLines = True, CInt(1), CInt(0)))
+            ChartGroupNode.SetAttribute(AN_HasHiLoLines, IIf(.HasHiLoLines = True, 1, 0))
             '指定雷达图中的数据系列是否带有分类标志
-            ChartGroupNode.SetAttribute(AN_HasRadarAxisLabels, IIf(.HasRadarAxisLabels = True, CInt(1), CInt(0)))
+            ChartGroupNode.SetAttribute(AN_HasRadarAxisLabels, IIf(.HasRadarAxisLabels = True, 1, 0))
             '连接线是否可见
-            ChartGroupNode.SetAttribute(AN_HasSeriesLines, IIf(.HasSeriesLines = True, CInt(1), CInt(0)))
+            ChartGroupNode.SetAttribute(AN_HasSeriesLines, IIf(.HasSeriesLines = True, 1, 0))
             '涨-跌柱线是否可见
-            ChartGroupNode.SetAttribute(AN_HasUpDownBars, IIf(.HasUpDownBars = True, CInt(1), CInt(0)))
+            ChartGroupNode.SetAttribute(AN_HasUpDownBars, IIf(.HasUpDownBars = True, 1, 0))
             '第二绘图区的大小
             ChartGroupNode.SetAttribute(AN_SecondPlotSize, .SecondPlotSize)
             '是否有气泡图是否有负数区域，否则只有正数区域
-            ChartGroupNode.SetAttribute(AN_ShowNegativeBubbles, IIf(.ShowNegativeBubbles = True, CInt(1), CInt(0)))
+            ChartGroupNode.SetAttribute(AN_ShowNegativeBubbles, IIf(.ShowNegativeBubbles = True, 1, 0))
             '设置条形图中两个条形之间的重叠程度的大小(仅条形图适用），范围是从 - 100 到100 (重叠面积％)
             ChartGroupNode.SetAttribute(AN_Overlap, .Overlap)
             '指定气泡图中的数据值用于控制气泡的大小
@@ -154,7 +154,7 @@ Partial Module modGetWebContent
             ChartGroupNode.SetAttribute(AN_SplitType, CInt(.SplitType))
             '指定主绘图区和第二绘图区之间分隔数据点的分界值
             ChartGroupNode.SetAttribute(AN_SplitValue, .SplitValue)
-            ChartGroupNode.SetAttribute(AN_VaryByCategories, IIf(.VaryByCategories = True, CInt(1), CInt(0)))
+            ChartGroupNode.SetAttribute(AN_VaryByCategories, IIf(.VaryByCategories = True, 1, 0))
         End With
     End Sub
 
@@ -241,28 +241,28 @@ Partial Module modGetWebContent
             ' Cleared first so a failing Item call leaves Nothing and the axis is skipped.
             objAxis = Nothing
 
-            objAxis = axesObj.Item(CType(i, Excel.XlAxisType), 1)
+            objAxis = axesObj.Item(CType(i, Excel.XlAxisType), Excel.XlAxisGroup.xlPrimary)
             If objAxis Is Nothing Then
                 GoTo LabCountinue
             End If
 
             Select Case i
-                Case 1 'xlCategory = 1
+                Case Excel.XlAxisType.xlCategory
                     axisType = ET_Chart_axisX
-                Case 2 'xlValue = 2
+                Case Excel.XlAxisType.xlValue
                     axisType = ET_Chart_axisY
-                Case 3 'xlSeriesAxis = 3
+                Case Excel.XlAxisType.xlSeriesAxis
                     axisType = ET_Chart_axisZ
             End Select
 
-            f_GetChart_Axis2Xml(axisType, axesObj.Item(CType(i, Excel.XlAxisType), 1), axesRoot) 'AxisGroup = xlPrimary
+            f_GetChart_Axis2Xml(axisType, axesObj.Item(CType(i, Excel.XlAxisType), Excel.XlAxisGroup.xlPrimary), axesRoot)
 
             ' Only the value axis is looked up in the secondary group. Its node uses the same axis
             ' type and is told apart by the AxisGroup attribute.
-            If i = 2 Then
+            If i = Excel.XlAxisType.xlValue Then
                 'x 值坐标轴的方称 可用 y 轴替代
                 objAxis = Nothing
-                objAxis = axesObj.Item(CType(i, Excel.XlAxisType), 2)
+                objAxis = axesObj.Item(CType(i, Excel.XlAxisType), Excel.XlAxisGroup.xlSecondary)
                 If objAxis Is Nothing Then
                     GoTo LabCountinue
                 End If
@@ -332,7 +332,7 @@ LabCountinue:
 
         '坐标轴的展示单位
         If Ax.HasDisplayUnitLabel = True Then
-            axisNode.SetAttribute(AN_HasDisplayUnitLabel, CInt(1))
+            axisNode.SetAttribute(AN_HasDisplayUnitLabel, 1)
             axisNode.SetAttribute(AN_DisplayUnit, CInt(Ax.DisplayUnit))
             ' DisplayUnitCustom is written only for a custom display unit.
             If CInt(Ax.DisplayUnit) = -4114 Then 'xlCustom
@@ -402,7 +402,7 @@ LabCountinue:
             If sSize_excel <> "" Then
                 .SetAttribute(AN_Size_ExcelID, sSize_excel)
                 ' Bold is written only together with the Excel size.
-                .SetAttribute(AN_Bold, CInt(bBold)) '粗体
+                .SetAttribute(AN_Bold, bBold) '粗体
             End If
 
             If sColor <> "" Then

@@ -52,7 +52,7 @@ Partial Module modGetWebContent
     Private Sub f_GetChart_Series2Xml(ByVal thisSeries As Excel.Series, _
                     ByVal seriesNode As Xml.XmlElement, _
                     ByVal sBk As String, ByRef errMsg As String)
-        Dim sngString As String
+        Dim sFormula As String
         Dim arr() As String
         Err.Clear()
         Dim borderNode As Xml.XmlElement
@@ -68,25 +68,25 @@ Partial Module modGetWebContent
         f_GetChart_SeriesProp2Xml(thisSeries, seriesNode)
         ' Cleared so that Err.Number below reflects only the Formula read.
         Err.Clear()
-        sngString = thisSeries.Formula
+        sFormula = thisSeries.Formula
         If Err.Number <> 0 Then
             Err.Clear()
             ' Without a formula, the array is built in the same order a split formula gives:
             ' caption, categories, values.
             ReDim arr(2)
-            sngString = thisSeries.Name
-            arr(0) = sngString
+            sFormula = thisSeries.Name
+            arr(0) = sFormula
             thisRange = thisSeries.XValues
             arr(1) = thisRange.Address
             thisRange = thisSeries.Values
             arr(2) = thisRange.Address
         Else
-            seriesNode.SetAttribute(clsContent.cstcAttChartSeriesFormula, sngString)
-            arr = Split(sngString, ",")
+            seriesNode.SetAttribute(clsContent.cstcAttChartSeriesFormula, sFormula)
+            arr = Split(sFormula, ",")
             ' A plain SERIES formula has four arguments, so UBound is 3; more pieces mean commas
             ' inside a sheet name or a multi-area reference.
             If UBound(arr) > 4 Then
-                f_GetChart_ParseSeriesFormula(sngString, arr)
+                f_GetChart_ParseSeriesFormula(sFormula, arr)
             End If
         End If
 
@@ -155,32 +155,32 @@ lblExit:
         arr = Split(formula, ",")
 
         Dim lPos As Int32
-        Dim sngString As String
+        Dim sArgs As String
         lPos = InStr(formula, "(")
         Dim lPos1 As Int32
         lPos1 = InStrRev(formula, ",")
         ' Takes the text between the first "(" and the last comma, which leaves out the final
         ' argument.
-        sngString = Mid(formula, lPos + 1, lPos1 - lPos - 1)
+        sArgs = Mid(formula, lPos + 1, lPos1 - lPos - 1)
 
-        If Left(sngString, 1) = "'" Then
-            lPos = InStr(sngString, "'!")
-            arr(1) = Mid(sngString, 2, lPos - 2)
+        If Left(sArgs, 1) = "'" Then
+            lPos = InStr(sArgs, "'!")
+            arr(1) = Mid(sArgs, 2, lPos - 2)
             ' Moves lPos from the quote onto the "!", so both branches continue just past the
             ' sheet separator.
             lPos = lPos + 1
         Else
-            lPos = InStr(sngString, "!")
+            lPos = InStr(sArgs, "!")
         End If
-        If lPos + 1 = Len(sngString) Then
+        If lPos + 1 = Len(sArgs) Then
             arr(2) = ""
             GoTo lblExit
         End If
-        sngString = Mid(sngString, lPos + 1)
-        If Left(sngString, 1) = "'" Then
-            arr(2) = Mid(sngString, 2, Len(sngString) - 2)
+        sArgs = Mid(sArgs, lPos + 1)
+        If Left(sArgs, 1) = "'" Then
+            arr(2) = Mid(sArgs, 2, Len(sArgs) - 2)
         Else
-            arr(2) = sngString
+            arr(2) = sArgs
         End If
 lblExit:
 
@@ -194,28 +194,28 @@ lblExit:
         Dim lPos As Int32
         Dim ret As Boolean = False
         Dim tStr As String = ""
-        Dim sngString As String = ""
+        Dim sCaption As String = ""
         Dim r1 As Int32, c1 As Int32, r2 As Int32, c2 As Int32
         Dim shtName As String
         On Error Resume Next
         ' Everything up to the first "!" is discarded before the caption is examined.
         lPos = InStr(1, captionInFormula, "!")
-        sngString = Mid(captionInFormula, lPos + 1)
+        sCaption = Mid(captionInFormula, lPos + 1)
 
-        lPos = InStr(1, sngString, ",")
+        lPos = InStr(1, sCaption, ",")
         ' With no comma left, the text is treated as a literal caption rather than a cell
         ' reference.
         If lPos = 0 Then
             captionNode.SetAttribute(clsContent.cstcAttSeriesCaptionHasquote, 1)
-            If sngString <> "" Then
-                If Left(sngString, 1) = "(" And Right(sngString, 1) = ")" And Len(sngString) > 2 Then
-                    sngString = Mid(sngString, 2, Len(sngString) - 2)
+            If sCaption <> "" Then
+                If Left(sCaption, 1) = "(" And Right(sCaption, 1) = ")" And Len(sCaption) > 2 Then
+                    sCaption = Mid(sCaption, 2, Len(sCaption) - 2)
                 End If
             End If
-            captionNode.InnerText = sngString
+            captionNode.InnerText = sCaption
         Else
-            Dim leftStr As String = Mid(sngString, 1, lPos - 1)
-            Dim rightStr As String = Mid(sngString, lPos + 1)
+            Dim leftStr As String = Mid(sCaption, 1, lPos - 1)
+            Dim rightStr As String = Mid(sCaption, lPos + 1)
             lPos = InStr(leftStr, "!")
             If lPos > 1 Then
                 leftStr = Mid(leftStr, lPos + 1)
@@ -251,24 +251,24 @@ lblExit:
     'rng: Address(1,1)
     Private Function rngBound(ByVal rng As String, ByRef r1 As Int32, ByRef c1 As Int32, ByRef r2 As Int32, ByRef c2 As Int32, Optional ByRef errMsg As String = "") As Boolean
         On Error GoTo lblError
-        Dim strAdd1 As String
-        Dim strAdd2 As String
+        Dim sCell2 As String
+        Dim sCell1 As String
         Dim lPos As Int64
         Dim ret As Boolean = False
         lPos = InStr(rng, clsConstant.cstrcColon)
         If lPos = 0 Then
-            strAdd2 = rng
-            strAdd1 = strAdd2
+            sCell1 = rng
+            sCell2 = sCell1
         Else
-            strAdd2 = Mid(rng, 1, lPos - 1)
-            strAdd1 = Mid(rng, lPos + 1)
+            sCell1 = Mid(rng, 1, lPos - 1)
+            sCell2 = Mid(rng, lPos + 1)
         End If
 
 
-        If Not CellInterpreter(strAdd2, r1, c1, errMsg) Then
+        If Not CellInterpreter(sCell1, r1, c1, errMsg) Then
             GoTo lblExit
         End If
-        If Not CellInterpreter(strAdd1, r2, c2, errMsg) Then
+        If Not CellInterpreter(sCell2, r2, c2, errMsg) Then
             GoTo lblExit
         End If
 
@@ -296,7 +296,7 @@ lblError:
     Public Function CellInterpreter(ByVal CellAddr As String, ByRef rn As Int32, ByRef cn As Int32, Optional ByRef errMsg As String = "") As Boolean
         On Error GoTo lblError
 
-        Dim wnd As String
+        Dim sChar As String
         Dim ret As Boolean = False
         Dim i, L As Int32
         ' Dollar signs are stripped, so "$AB$12" is read as column "AB" and row "12".
@@ -312,12 +312,12 @@ lblError:
         ' Characters before the first digit form the column name; the first digit and everything
         ' after it form the row.
         For i = 1 To L
-            wnd = Mid(sAddr, i, 1)
-            If IsNumeric(wnd) Then
+            sChar = Mid(sAddr, i, 1)
+            If IsNumeric(sChar) Then
                 rowName = Mid(sAddr, i)
                 Exit For
             Else
-                colName = colName & wnd
+                colName = colName & sChar
             End If
         Next i
         ' A failed call leaves rn at 0, but cn is not reset.

@@ -77,7 +77,7 @@ Partial Module modGetWebContent
         End With
     End Sub
 
-    Private Function f_GetChart_appendItem(ByRef rootNode As System.Xml.XmlElement, ByRef sheetName As String, ByVal rng As String, ByVal s As String, ByRef errMsg As String) As Boolean
+    Private Function f_GetChart_appendItem(ByRef rootNode As System.Xml.XmlElement, ByRef sheetName As String, ByVal rng As String, ByVal sBk As String, ByRef errMsg As String) As Boolean
         On Error GoTo ErrHand
 
         Dim rngRange As Microsoft.Office.Interop.Excel.Range, idxRange As Microsoft.Office.Interop.Excel.Range
@@ -85,7 +85,7 @@ Partial Module modGetWebContent
         Dim sheetIndex As String
         Dim WorkSht As Microsoft.Office.Interop.Excel.Worksheet
 
-        sheetIndex = f_currentSheet(sheetName, s, "")
+        sheetIndex = f_currentSheet(sheetName, sBk, "")
         ' An empty index means the sheet was not found. The user is told and the function returns
         ' False without adding an item.
         If sheetIndex = "" Then
@@ -134,13 +134,13 @@ ErrHand:
         Dim sToken As String
         Dim j, k As Integer
 
-        Dim nItemsOfHash As Integer
+        Dim iNameCount As Integer
         Dim name1 As String
         dNames = New Hashtable
         On Error GoTo ErrHand
 
-        nItemsOfHash = m_oXl.Names.Count
-        For j = 1 To nItemsOfHash
+        iNameCount = m_oXl.Names.Count
+        For j = 1 To iNameCount
             'dNames is to save the names of the PBVs configured in the range names.
             name1 = Mid(m_oXl.Names(j).Name, InStr(m_oXl.Names(j).Name, ESCore.chStringDelimited) + 1)
             If Not dNames.ContainsKey(name1) Then
@@ -184,7 +184,7 @@ ErrHand:
     Private Function fs_getToken(ByVal s As String, ByRef iNewP As Integer, ByRef sMise2 As String) As String
 
         Dim j As Integer
-        Dim k As Boolean
+        Dim bFound As Boolean
         Dim ct As String
         Dim ctPrev As String
         Dim lp As Integer
@@ -196,9 +196,9 @@ ErrHand:
         If s = "" Then fs_getToken = "" : Exit Function
         lp = iNewP
         j = Len(s)
-        k = False : ct = "" : ctPrev = ""
+        bFound = False : ct = "" : ctPrev = ""
 
-        Do While Not k And lp <= j
+        Do While Not bFound And lp <= j
             ctPrev = ct
             ct = Mid(s, lp, 1)
             lp = lp + 1
@@ -208,14 +208,14 @@ ErrHand:
                 ' iNewP to 4.
                 If ct = "," And ctPrev = "R" Then
                 Else
-                    k = True
+                    bFound = True
                 End If
             End If
         Loop
 
-        ret = Mid(s, iNewP, lp - iNewP - IIf(k, 1, 0))
+        ret = Mid(s, iNewP, lp - iNewP - IIf(bFound, 1, 0))
         ' sMise2 is "" when the scan ran off the end of s without finding a delimiter.
-        If Not k Then
+        If Not bFound Then
             sMise2 = ""
         Else
             sMise2 = Mid(s, lp - 1, 1)
@@ -233,7 +233,7 @@ ErrHand:
         Dim bIsRng As Boolean
         Dim colCnt1, colCnt2, rowCnt1, rowCnt2 As Integer
         Dim rngItm, rcCnfItm As System.Xml.XmlElement
-        Dim rngID, areaSpec, s1, sOldToken, bookName, sheetName As String
+        Dim rngID, areaSpec, s1, sOldToken, bookName, cellSpec As String
         Dim i As Integer
         Dim rng As Microsoft.Office.Interop.Excel.Range
         Dim sheet As Microsoft.Office.Interop.Excel.Worksheet = Nothing
@@ -264,21 +264,21 @@ ErrHand:
 
         'The token, including the comma or colon previous, in case of a rng name is configured.  To reserve a workbook name.
 
-        sheetName = Mid(sToken, InStr(sToken, "!") + 1)
+        cellSpec = Mid(sToken, InStr(sToken, "!") + 1)
         bIsRng = False
         'Continutity of range name. If and only if the range name is only cellAddress.(Special condition! Not in common sense)
-        If dNames.ContainsKey(sheetName) Then
-            rng = sheet.Range(sheetName)
+        If dNames.ContainsKey(cellSpec) Then
+            rng = sheet.Range(cellSpec)
             If rng Is Nothing Then
                 'Should never occur. 2/16/2013
-                Err.Raise(-2147221404, , r & "-" & c & ":" & spec & "中的数据项:" & sheetName & "不可识别！")
+                Err.Raise(-2147221404, , r & "-" & c & ":" & spec & "中的数据项:" & cellSpec & "不可识别！")
             Else
                 'Only when the range name represents a cell should report the range Address.
-                sheetName = sheet.Range(sheetName).Address(ReferenceStyle:=Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1)
+                cellSpec = sheet.Range(cellSpec).Address(ReferenceStyle:=Microsoft.Office.Interop.Excel.XlReferenceStyle.xlA1)
             End If
         End If
 
-        If areaBound(sheetName, r, c, ar1, ar2, errMsg, displaceR, displaceC) Then
+        If areaBound(cellSpec, r, c, ar1, ar2, errMsg, displaceR, displaceC) Then
             bIsRng = True
             rowCnt1 = ar1.r
             ' The second row and column are never below the first, even when ar2 is left at zero
@@ -286,7 +286,7 @@ ErrHand:
             rowCnt2 = IIf(ar1.r < ar2.r, ar2.r, ar1.r)
             colCnt1 = ar1.c
             colCnt2 = IIf(ar1.c < ar2.c, ar2.c, ar1.c)
-            s1 = chStringDelimited & sheetName & chStringDelimited
+            s1 = chStringDelimited & cellSpec & chStringDelimited
             rngItm = PasNode.SelectSingleNode("//rg[@sheet='" & i & "' and @cellactivec1='" & s1 & "']")
 
             If rngItm Is Nothing Then
@@ -328,7 +328,7 @@ ErrHand:
         If Not bIsRng Then
             ' InStr("END", x) is true for any non-empty part of "END", so a trimmed token of "E",
             ' "N", "D", "EN", "ND" or "END" all count as the end marker here.
-            If InStr("END", UCase(Trim(sheetName))) > 0 Then
+            If InStr("END", UCase(Trim(cellSpec))) > 0 Then
                 If isValidate Then
                 Else
                     rngItm = PasNode.ParentNode

@@ -10,28 +10,28 @@ Partial Module modGetWebContent
 	Private Function f_GetPics(ByRef picsNode As XmlElement, ByVal sBk As String, ByVal sPath As String, ByRef errMsg As String) As Boolean
 		
         Dim oPic As XmlElement
-        Dim oS As Microsoft.Office.Interop.Excel.Shape
-        Dim ooS As Microsoft.Office.Interop.Excel.Worksheet
+        Dim oShape As Microsoft.Office.Interop.Excel.Shape
+        Dim oWS As Microsoft.Office.Interop.Excel.Worksheet
         Dim oWB As Microsoft.Office.Interop.Excel.Workbook
         oWB = m_oXl.ActiveWorkbook
-        For Each ooS In oWB.Worksheets
-            If ooS.Shapes.Count > 0 Then
-                For Each oS In ooS.Shapes
-                    Select Case oS.Type
+        For Each oWS In oWB.Worksheets
+            If oWS.Shapes.Count > 0 Then
+                For Each oShape In oWS.Shapes
+                    Select Case oShape.Type
                         Case MsoShapeType.msoPicture, MsoShapeType.msoLinkedPicture
                             oPic = moXML.CreateElement("picture")
                             picsNode.AppendChild(oPic)
-                            With oS
+                            With oShape
                                 oPic.SetAttribute("shapeName", .Name)
                                 oPic.SetAttribute("locateType", "绝对")
-                                oPic.SetAttribute("sheetIndex", ooS.Index)
+                                oPic.SetAttribute("sheetIndex", oWS.Index)
                                 '此为图片名 使用时附加路径，并在.item之前获取，名称会和old一个类型，不想处理。。
                                 oPic.SetAttribute("name", .Name)
                                 ' SetAttribute replaces the value set above, so the output always
                                 ' holds AbsoluteSize.
                                 oPic.SetAttribute("locateType", "AbsoluteSize")
                                 oPic.SetAttribute("refCellAdress", "Absolute")
-                                oPic.SetAttribute("mapName", oS.Name & ".jpg")
+                                oPic.SetAttribute("mapName", oShape.Name & ".jpg")
                                 oPic.SetAttribute("height", CStr(.Height))
                                 oPic.SetAttribute("width", CStr(.Width))
                                 oPic.SetAttribute("posY", CStr(.Top))
@@ -63,7 +63,7 @@ endF:
         Dim oChart As Microsoft.Office.Interop.Excel.ChartObject
         Dim oChartNode As XmlElement
         Dim i As Integer
-        Dim ooS As Microsoft.Office.Interop.Excel.Worksheet
+        Dim oWS As Microsoft.Office.Interop.Excel.Worksheet
 
         Dim lsCount As Integer
         Dim oWB As Microsoft.Office.Interop.Excel.Workbook
@@ -73,12 +73,12 @@ endF:
         lsCount = m_oXl.ActiveWorkbook.Worksheets.Count
         oWB = m_oXl.ActiveWorkbook
         For i = 1 To lsCount
-            ooS = oWB.Worksheets.Item(i)
-            If ooS.ChartObjects().Count() = 0 Then
+            oWS = oWB.Worksheets.Item(i)
+            If oWS.ChartObjects().Count() = 0 Then
             Else
-                For Each oChart In ooS.ChartObjects
+                For Each oChart In oWS.ChartObjects
                     oChartNode = moXML.CreateElement("chart")
-                    ' This index is 0-based, while pictures write the 1-based ooS.Index.
+                    ' This index is 0-based, while pictures write the 1-based oWS.Index.
                     oChartNode.SetAttribute("sheetIndex", CStr(i - 1))
                     chartsNode.AppendChild(oChartNode)
                     f_GetChart(oChart, oChartNode, sBk, errMsg)
@@ -91,7 +91,7 @@ endF:
  
 	
 	Private Sub f_GetCharts_getSeries(ByVal oSeries As Microsoft.Office.Interop.Excel.Series, ByRef oDS As XmlElement, ByVal sBk As String, ByRef errMsg As String)
-        Dim i, big As Integer, [aS]() As String
+        Dim i, iUpper As Integer, sParts() As String
         Dim cx As String, cs As String
         Dim oX As XmlElement, oY As XmlElement, oSerie As XmlElement, oS As XmlElement
         On Error GoTo endSE
@@ -105,29 +105,29 @@ endF:
         cx = oSeries.Formula
         If Err.Number <> 0 Then
             Err.Clear()
-            ReDim [aS](2)
+            ReDim sParts(2)
             cx = oSeries.Name
-            [aS](0) = cx
-            [aS](1) = CType(oSeries.XValues, Excel.Range).Address()
-            [aS](2) = CType(oSeries.Values, Excel.Range).Address()
+            sParts(0) = cx
+            sParts(1) = CType(oSeries.XValues, Excel.Range).Address()
+            sParts(2) = CType(oSeries.Values, Excel.Range).Address()
         Else
             ' A series formula reads like =SERIES(name,categories,values,order), so after
-            ' splitting on commas [aS](0) holds the name part, [aS](1) the category range and
-            ' [aS](2) the value range.
-            [aS] = Split(cx, ",")
+            ' splitting on commas sParts(0) holds the name part, sParts(1) the category range and
+            ' sParts(2) the value range.
+            sParts = Split(cx, ",")
         End If
         ' From here any error jumps to getSE. oSerie is already appended, so a failure leaves a
         ' partly filled serie element in the output.
         On Error GoTo getSE
-        i = InStr(1, [aS](0), "!")
-        cx = Mid([aS](0), i + 1)
+        i = InStr(1, sParts(0), "!")
+        cx = Mid(sParts(0), i + 1)
         i = InStr(1, cx, "$")
         ' A name with no $ is not a cell reference, and its text is stored as is with dataType 1.
         If i = 0 Then
             oX.SetAttribute("dataType", 1)
             oX.InnerText = cx
         Else
-            cs = Mid([aS](0), 1, InStr(1, [aS](0), "!") - 1)
+            cs = Mid(sParts(0), 1, InStr(1, sParts(0), "!") - 1)
             cs = Mid(cs, InStr(cs, "(") + 1)
             cx = Mid(cx, i + 1)
             ' A quote after other text keeps only what follows the quote and drops the closing
@@ -138,20 +138,20 @@ endF:
                 cs = Left(cs, Len(cs) - 1)
             End If
             If cs.StartsWith("'") Then cs = cs.Substring(1, cs.Length - 2)
-            Dim sn As String = f_currentSheet(cs, sBk, "")
+            Dim sSheetIndex As String = f_currentSheet(cs, sBk, "")
             ' An empty result means the sheet was not found. The message is added and the rest of
             ' this series is skipped, so sYval and sZval are not written.
-            If sn = "" Then
+            If sSheetIndex = "" Then
                 errMsg &= vbCrLf & Replace(ResourceExternal.LoadResString("19009"), "#1#", "'" & cs & "'")
                 GoTo getSE
             End If
             oX.SetAttribute("dataType", 0)
-            oX.SetAttribute("sheet", sn)
-            ' sn is read as a worksheet index here, so f_currentSheet must return a number.
-            Dim sheet1 As Microsoft.Office.Interop.Excel.Worksheet = m_oXl.ActiveWorkbook.Worksheets.Item(CInt(sn))
+            oX.SetAttribute("sheet", sSheetIndex)
+            ' sSheetIndex is read as a worksheet index here, so f_currentSheet must return a number.
+            Dim oWS As Microsoft.Office.Interop.Excel.Worksheet = m_oXl.ActiveWorkbook.Worksheets.Item(CInt(sSheetIndex))
             Dim oRng As Microsoft.Office.Interop.Excel.Range
 
-            oRng = sheet1.Range(cx)
+            oRng = oWS.Range(cx)
             ' The stored address has no $, for example $B$1 becomes B1.
             cx = Replace(cx, "$", "")
             oX.SetAttribute("refRngAddress", cx)
@@ -164,7 +164,7 @@ endF:
         oSerie.AppendChild(oY)
 
 
-        cx = [aS](1)
+        cx = sParts(1)
         cs = ""
         ' A category part with no sheet, such as an empty one in =SERIES(,,Sheet1!$B$2:$B$5,1),
         ' falls back to the values held in the series.
@@ -180,8 +180,8 @@ endF:
             If cs.StartsWith("'") Then cs = cs.Substring(1, cs.Length - 2)
             f_GetChart_appendItem(oY, cs, cx, sBk, errMsg)
         ElseIf LCase(TypeName(oSeries.XValues)) = "variant()" Then
-            big = UBound(oSeries.XValues) ' 得到值 以数组形式存在
-            For i = 1 To big
+            iUpper = UBound(oSeries.XValues) ' 得到值 以数组形式存在
+            For i = 1 To iUpper
                 If cs.Length = 0 Then
                     cs = oSeries.XValues(i)
                 Else
@@ -193,13 +193,13 @@ endF:
         Dim oDSets As XmlElement
         oDSets = moXML.CreateElement("sZval")
         oSerie.AppendChild(oDSets)
-        cx = [aS](2)
+        cx = sParts(2)
         i = InStr(1, cx, "!")
         If i > 0 Then cx = Mid(cx, i + 1)
         i = InStr(1, cx, "!")
         If i > 0 Then cx = Mid(cx, i + 1)
         i = InStr(1, cx, "!")
-        cs = Left([aS](2), Len([aS](2)) - Len(cx) - 1)
+        cs = Left(sParts(2), Len(sParts(2)) - Len(cx) - 1)
         cx = Mid(cx, i + 1)
         i = InStr(cs, "'")
         If i > 1 Then
