@@ -1,3 +1,4 @@
+Imports ESClientEvent
 Imports Microsoft.Office.Core
 
 Public Class CommandTests
@@ -55,8 +56,8 @@ Public Class CommandTests
     Public Sub PasteIsCancelledOnlyForValueOnlyPasteOnACaseBook()
         Run("login " & ConnState)
         Dim op As Object = Host.AddIn.GetXlOperator()
-        For Each c In {New With {.bk = 2, .vonly = True, .cancel = True}, New With {.bk = 2, .vonly = False, .cancel = False},
-                       New With {.bk = 1, .vonly = True, .cancel = False}}
+        For Each c In {New With {.bk = CESEnum_BookType.BkCase, .vonly = True, .cancel = True}, New With {.bk = CESEnum_BookType.BkCase, .vonly = False, .cancel = False},
+                       New With {.bk = CESEnum_BookType.BkTmp, .vonly = True, .cancel = False}}
             op.SetBookProp(c.bk, True, c.vonly, False)
             Dim out As String = Run("click btnPaste")
             Assert.Contains("CancelDefault " & c.cancel, out)

@@ -1,3 +1,4 @@
+Imports ESClientEvent
 Imports Microsoft.Office.Core
 
 Public Class RibbonTests
@@ -41,7 +42,7 @@ Public Class RibbonTests
             Assert.Equal(v < "14", ui.Contains("""MenuDesign""") AndAlso Not ui.Contains("MenuDesign2007"))
             If h.Ribbon IsNot Nothing Then
                 h.Ribbon.Calls.Clear()
-                h.AddIn.GetXlOperator().SetBookProp(2, True, False, False)
+                h.AddIn.GetXlOperator().SetBookProp(CESEnum_BookType.BkCase, True, False, False)
                 If v < "14" Then
                     Assert.True(h.Ribbon.Calls.All(Function(c) c = "Invalidate"))
                 Else
@@ -65,15 +66,15 @@ Public Class RibbonTests
     <Fact>
     Public Sub PasteCallbacksFollowBookState()
         Dim op As Object = Host.AddIn.GetXlOperator()
-        For Each c In {New With {.bk = 1, .paste = True, .vonly = True, .visible = True, .pv = True, .npv = True},
-                       New With {.bk = 2, .paste = True, .vonly = True, .visible = True, .pv = True, .npv = False},
-                       New With {.bk = 2, .paste = True, .vonly = False, .visible = True, .pv = False, .npv = True},
-                       New With {.bk = 2, .paste = False, .vonly = True, .visible = False, .pv = False, .npv = False}}
+        For Each c In {New With {.bk = CESEnum_BookType.BkTmp, .paste = True, .vonly = True, .visible = True, .pv = True, .npv = True},
+                       New With {.bk = CESEnum_BookType.BkCase, .paste = True, .vonly = True, .visible = True, .pv = True, .npv = False},
+                       New With {.bk = CESEnum_BookType.BkCase, .paste = True, .vonly = False, .visible = True, .pv = False, .npv = True},
+                       New With {.bk = CESEnum_BookType.BkCase, .paste = False, .vonly = True, .visible = False, .pv = False, .npv = False}}
             op.SetBookProp(c.bk, c.paste, c.vonly, False)
             Assert.Equal(c.visible, Cb("getPasteVisible", "btnPaste"))
             Assert.Equal(c.pv, Cb("getPasteVOnly", "btnPasteValue"))
             Assert.Equal(c.npv, Cb("getNotPasteVOnly", "btnPaste"))
-            Assert.Equal(c.bk <> 2, Cb("getNotCaseBook", "btnCal"))
+            Assert.Equal(c.bk <> CESEnum_BookType.BkCase, Cb("getNotCaseBook", "btnCal"))
         Next
     End Sub
 

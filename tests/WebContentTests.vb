@@ -28,7 +28,7 @@ Public Class WebContentTests
     End Function
 
     Private Shared Sub Edges(ByVal rg As Excel.Range, ByVal weight As Integer)
-        For Each i As Excel.XlBordersIndex In {7, 8, 9, 10, 11, 12}
+        For Each i As Excel.XlBordersIndex In {Excel.XlBordersIndex.xlEdgeLeft, Excel.XlBordersIndex.xlEdgeTop, Excel.XlBordersIndex.xlEdgeBottom, Excel.XlBordersIndex.xlEdgeRight, Excel.XlBordersIndex.xlInsideVertical, Excel.XlBordersIndex.xlInsideHorizontal}
             rg.Borders(i).LineStyle = 1
             rg.Borders(i).Weight = weight
         Next
@@ -59,7 +59,7 @@ Public Class WebContentTests
             "type A2 ""Pens""", "type B2 120", "type A3 ""Ink""", "type B3 1234.5", "prop B2:B3 NumberFormat ""#,##0.00""", "type B5 =SUM(B2:B3)",
             "type A7 ""Merged""", "merge A7:C8", "chart A1:B3", "picture F2 /tmp/webcontent.png", "sheet Calc")
         Edges(ws.Range("A1:B5"), 2)
-        ws.Range("B2:B3").FormatConditions.Add(Excel.XlFormatConditionType.xlCellValue, 5, "=100").Interior.Color = 255
+        ws.Range("B2:B3").FormatConditions.Add(Excel.XlFormatConditionType.xlCellValue, Excel.XlFormatConditionOperator.xlGreater, "=100").Interior.Color = 255
         Dim doc As XmlDocument = WebContent()
         For Each sh As String In {"Calc", "Sheet1"}
             Assert.Equal(1, Count(doc, "/WebContent/Workbook/Sheet[@name='" & sh & "']/SheetAttribute/Sheet"))
@@ -103,7 +103,7 @@ Public Class WebContentTests
     Public Sub UsedRangeIsWidenedToA1()
         Dim ws As Excel.Worksheet = NewBook()
         ws.Range("C3:D4").Value = "x"
-        ws.Range("A1").FormatConditions.Add(Excel.XlFormatConditionType.xlCellValue, 5, "=0")
+        ws.Range("A1").FormatConditions.Add(Excel.XlFormatConditionType.xlCellValue, Excel.XlFormatConditionOperator.xlGreater, "=0")
         ws.Range("A1:A2").EntireRow.Hidden = True
         Dim doc As XmlDocument = WebContent()
         Assert.Equal(1, Count(doc, "//FormatConditions/fcs/osts[@sheetid='2' and @r1='1' and @c1='1']"))
@@ -119,7 +119,7 @@ Public Class WebContentTests
             sh.Range("C1").Value = "VL"
             sh.Range("D1").Formula = "=A1"
             sh.Range("A3:B4").Merge()
-            sh.Range("E1").FormatConditions.Add(Excel.XlFormatConditionType.xlCellValue, 5, "=0")
+            sh.Range("E1").FormatConditions.Add(Excel.XlFormatConditionType.xlCellValue, Excel.XlFormatConditionOperator.xlGreater, "=0")
         Next
         ws.Visible = Excel.XlSheetVisibility.xlSheetHidden
         Dim doc As XmlDocument = WebContent()
@@ -138,7 +138,7 @@ Public Class WebContentTests
         ws.Range("B2").Formula = "=1+1"
         ws.Range("B2:D3").Merge()
         Edges(ws.Range("B2:D3"), 2)
-        ws.Range("B2:D3").FormatConditions.Add(Excel.XlFormatConditionType.xlCellValue, 5, "=0")
+        ws.Range("B2:D3").FormatConditions.Add(Excel.XlFormatConditionType.xlCellValue, Excel.XlFormatConditionOperator.xlGreater, "=0")
         Dim doc As XmlDocument = WebContent()
         Assert.Equal(1, Count(doc, "//Book/Sheet[@index='2']/Pc[@r>=2 and @r<=3 and @c1>=2 and @c1<=4]"))
         Assert.Equal(1, Count(doc, "//Book/Sheet[@index='2']/Pc[@r='2' and @c1='2' and @r2='3' and @c2='4' and @hf='1']"))
@@ -233,7 +233,7 @@ Public Class WebContentTests
     <Fact>
     Public Sub ActiveSheetSelectionAndReferenceStyleAreRestored()
         Dim ws As Excel.Worksheet = NewBook()
-        ws.Range("A1").FormatConditions.Add(Excel.XlFormatConditionType.xlCellValue, 5, "=0")
+        ws.Range("A1").FormatConditions.Add(Excel.XlFormatConditionType.xlCellValue, Excel.XlFormatConditionOperator.xlGreater, "=0")
         ws.Range("E3").Validation.Add(3, , , "=$A$1:$A$2")
         Run("select B3")
         Dim activated As New List(Of String)
@@ -276,7 +276,7 @@ Public Class WebContentTests
         ws.Range("B2:B3").Value = 1
         ws.Range("B2:B3").NumberFormat = "#'##0"
         For Each a As String In {"B2", "B3"}
-            ws.Range(a).FormatConditions.Add(Excel.XlFormatConditionType.xlCellValue, 5, "=0").NumberFormat = "0.00"
+            ws.Range(a).FormatConditions.Add(Excel.XlFormatConditionType.xlCellValue, Excel.XlFormatConditionOperator.xlGreater, "=0").NumberFormat = "0.00"
         Next
         Dim r = Function(i As Integer, fi As Integer) "<r i='" & i & "' tsty='1' rindex='" & i & "' cindex='2' copytype='0' srcrindex='" & i & "' srccindex='2'><fld Sc='2' Ec='2' fi='" & fi & "'/></r>"
         Dim doc As XmlDocument = WebContent("<Workbook><Sheet id='2' index='2' sheet='1'>" & r(2, 7) & r(3, 8) & "</Sheet></Workbook>")

@@ -187,23 +187,23 @@ Namespace Microsoft.Office.Interop.Excel
             Get
                 Dim i As Integer = Index
                 Select Case i
-                    Case Constants.xlLeft : i = 7
-                    Case Constants.xlTop : i = 8
-                    Case Constants.xlBottom : i = 9
-                    Case Constants.xlRight : i = 10
+                    Case Constants.xlLeft : i = XlBordersIndex.xlEdgeLeft
+                    Case Constants.xlTop : i = XlBordersIndex.xlEdgeTop
+                    Case Constants.xlBottom : i = XlBordersIndex.xlEdgeBottom
+                    Case Constants.xlRight : i = XlBordersIndex.xlEdgeRight
                 End Select
-                If rg Is Nothing OrElse (i = 11 AndAlso rg.NC = 1) OrElse (i = 12 AndAlso rg.NR = 1) Then
+                If rg Is Nothing OrElse (i = XlBordersIndex.xlInsideVertical AndAlso rg.NC = 1) OrElse (i = XlBordersIndex.xlInsideHorizontal AndAlso rg.NR = 1) Then
                     If Not own.ContainsKey(i) Then own(i) = New Border(New PropBag())
                     Return own(i)
                 End If
                 Dim r = rg.R, c = rg.C, nr = rg.NR, nc = rg.NC, r2 = r + nr - 1, c2 = c + nc - 1
                 Select Case i
-                    Case 7 : Return Edge(r, c, nr, 1, 7, r, c - 1, 10)
-                    Case 8 : Return Edge(r, c, 1, nc, 8, r - 1, c, 9)
-                    Case 9 : Return Edge(r2, c, 1, nc, 9, r2 + 1, c, 8)
-                    Case 10 : Return Edge(r, c2, nr, 1, 10, r, c2 + 1, 7)
-                    Case 11 : Return Edge(r, c, nr, nc - 1, 10, r, c + 1, 7)
-                    Case 12 : Return Edge(r, c, nr - 1, nc, 9, r + 1, c, 8)
+                    Case XlBordersIndex.xlEdgeLeft : Return Edge(r, c, nr, 1, XlBordersIndex.xlEdgeLeft, r, c - 1, XlBordersIndex.xlEdgeRight)
+                    Case XlBordersIndex.xlEdgeTop : Return Edge(r, c, 1, nc, XlBordersIndex.xlEdgeTop, r - 1, c, XlBordersIndex.xlEdgeBottom)
+                    Case XlBordersIndex.xlEdgeBottom : Return Edge(r2, c, 1, nc, XlBordersIndex.xlEdgeBottom, r2 + 1, c, XlBordersIndex.xlEdgeTop)
+                    Case XlBordersIndex.xlEdgeRight : Return Edge(r, c2, nr, 1, XlBordersIndex.xlEdgeRight, r, c2 + 1, XlBordersIndex.xlEdgeLeft)
+                    Case XlBordersIndex.xlInsideVertical : Return Edge(r, c, nr, nc - 1, XlBordersIndex.xlEdgeRight, r, c + 1, XlBordersIndex.xlEdgeLeft)
+                    Case XlBordersIndex.xlInsideHorizontal : Return Edge(r, c, nr - 1, nc, XlBordersIndex.xlEdgeBottom, r + 1, c, XlBordersIndex.xlEdgeTop)
                 End Select
                 Return New Border(New PropBag(rg, "Bd" & i & "."))
             End Get

@@ -510,16 +510,16 @@ Namespace Microsoft.Office.Interop.Excel
         ''' <summary>For whole rows or whole columns only, as in Excel.</summary>
         Public Property Hidden As Object
             Get
-                Dim set1 = HiddenSet(), first = If(NC = MaxCols, R, C), n = If(NC = MaxCols, NR, NC)
-                Dim count = set1.Where(Function(x) x >= first AndAlso x < first + n).Count()
+                Dim hiddenLines = HiddenSet(), first = If(NC = MaxCols, R, C), n = If(NC = MaxCols, NR, NC)
+                Dim count = hiddenLines.Where(Function(x) x >= first AndAlso x < first + n).Count()
                 If count = 0 Then Return False
                 If count = n Then Return True
                 Return DBNull.Value
             End Get
             Set(value As Object)
-                Dim set1 = HiddenSet(), first = If(NC = MaxCols, R, C), n = If(NC = MaxCols, NR, NC)
+                Dim hiddenLines = HiddenSet(), first = If(NC = MaxCols, R, C), n = If(NC = MaxCols, NR, NC)
                 For i = first To first + n - 1
-                    If CBool(value) Then set1.Add(i) Else set1.Remove(i)
+                    If CBool(value) Then hiddenLines.Add(i) Else hiddenLines.Remove(i)
                 Next
                 Sheet.Touch()
             End Set
