@@ -51,28 +51,24 @@ Class CustomUI
     End Function
 
     Friend Shared Function getCaseContent() As String
-        Dim str As String = getContent(CESEnum_TopMenu.Reports)
-
-        Return str
+        Return getContent(CESEnum_TopMenu.Reports)
     End Function
 
     Friend Shared Function getTmpContent() As String
-        Dim str As String = getContent(CESEnum_TopMenu.Design)
-        Return str
+        Return getContent(CESEnum_TopMenu.Design)
     End Function
     Private Shared Function getContent(ByVal Id As CESEnum_TopMenu) As String
-        Dim sContent As String = ""
         Dim oNode As System.Xml.XmlElement = CustomUIState.getDynamicMenuNode(Id)
         ' With no menu node the result is an empty string, not an empty menu.
         If oNode Is Nothing Then
-            Return sContent
+            Return ""
         End If
 
         Dim sXml As String = "<menu itemSize=""large"" id=""ReportTmpList"">"
-        Dim LabelID As String = ""
+        Dim sId As String = ""
         Dim imageMso As String = ""
-        For Each oNode_ As System.Xml.XmlElement In oNode.ChildNodes
-            With oNode_
+        For Each oItem As System.Xml.XmlElement In oNode.ChildNodes
+            With oItem
                 Dim sSize As String = ""
                 If .Attributes.GetNamedItem("size") IsNot Nothing Then
                     sSize = " size=""" & .GetAttribute("size") & """"
@@ -81,20 +77,20 @@ Class CustomUI
                 ' A LabelID containing "CUI" names a resource that holds the image name. Any other
                 ' value is used as the imageMso itself.
                 If (.GetAttribute("LabelID").Contains("CUI")) Then
-                    imageMso = ResourceExternal.LoadResString("" & .GetAttribute("LabelID"))
+                    imageMso = ResourceExternal.LoadResString(.GetAttribute("LabelID"))
                 Else
                     imageMso = .GetAttribute("LabelID")
                 End If
 
-                LabelID = .GetAttribute("id")
+                sId = .GetAttribute("id")
 
                 ' Buttons wired to onBtnClick are rewritten to call onMenuClick and keep their
                 ' label. Others keep their own handler and get no label.
                 If .GetAttribute("onAction") = "onBtnClick" Then
-                    sXml &= "<button" & sSize & " label=""" & .GetAttribute("label") & """ imageMso=""" & imageMso & """ onAction=""onMenuClick"" id=""" & LabelID & """/>"
+                    sXml &= "<button" & sSize & " label=""" & .GetAttribute("label") & """ imageMso=""" & imageMso & """ onAction=""onMenuClick"" id=""" & sId & """/>"
 
                 Else
-                    sXml &= "<button" & sSize & " onAction=""" & .GetAttribute("onAction") & """ imageMso=""" & imageMso & """ id=""" & LabelID & """/>"
+                    sXml &= "<button" & sSize & " onAction=""" & .GetAttribute("onAction") & """ imageMso=""" & imageMso & """ id=""" & sId & """/>"
                 End If
 
             End With

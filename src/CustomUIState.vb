@@ -73,8 +73,7 @@ Friend Class CustomUIState
     Friend Shared Function getDynamicMenuNode(ByVal Id As CESEnum_TopMenu) As XmlElement
         ' The enum is concatenated as its numeric value, so the XML ids must read like "TopMenu_"
         ' followed by that number.
-        Dim oRet As XmlElement = getNode(topPrefix & Id)
-        Return oRet
+        Return getNode(topPrefix & Id)
     End Function
 
 
@@ -111,23 +110,23 @@ Friend Class CustomUIState
         Dim i As Integer = 0
         Dim sh As String = ""
         Dim rt As String = ""
-        Dim rtId As String = "0"
+        Dim panelPara As String = "0"
         ' Children beyond the count are blanked and given parameter "0", so stale entries from an
         ' earlier list do not stay.
         For Each menuNode As XmlElement In oRuleTopMenu.ChildNodes
             sh = ""
             rt = ""
-            rtId = "0"
+            panelPara = "0"
             If i < count Then
                 sh = lstSh.GetValue(i).ToString
                 rt = lstRt.GetValue(i).ToString
-                rtId = "1"
+                panelPara = "1"
             End If
             With menuNode
                 .SetAttribute("stid", rt)
                 .SetAttribute("obj_id", sh)
                 .SetAttribute("title", sh)
-                .SetAttribute("dynamicPanelPara", rtId)
+                .SetAttribute("dynamicPanelPara", panelPara)
             End With
             i += 1
         Next
@@ -136,39 +135,39 @@ Friend Class CustomUIState
     Friend Shared Sub createRuleCut(ByVal strLists As String)
         Dim oRuleTopMenu As XmlElement = getNode("RulePanelTrace")
         Dim count As Integer = 0
-        Dim lstSh() As String = Nothing
-        Dim lstRt() As String = Nothing
+        Dim lstObjId() As String = Nothing
+        Dim lstTitle() As String = Nothing
         Dim lstDsc() As String = Nothing
         If Not String.IsNullOrEmpty(strLists) AndAlso strLists.Length > 0 AndAlso strLists <> ",,," Then
             ' The input is three sections split by ",,,", in the order id, title, description.
             Dim lst() As String = Split(strLists, ",,,")
-            lstSh = Split(lst.GetValue(0).ToString, ",")
-            lstRt = Split(lst.GetValue(1).ToString, ",")
+            lstObjId = Split(lst.GetValue(0).ToString, ",")
+            lstTitle = Split(lst.GetValue(1).ToString, ",")
             lstDsc = Split(lst.GetValue(2).ToString, ",")
-            count = lstSh.Length
+            count = lstObjId.Length
         End If
         oRuleTopMenu.SetAttribute("categoryNumber", count)
         Dim i As Integer = 0
-        Dim sh As String = ""
-        Dim rt As String = ""
+        Dim objId As String = ""
+        Dim title As String = ""
         Dim rdsc As String = ""
-        Dim rtId As String = ""
+        Dim panelPara As String = ""
         For Each menuNode As XmlElement In oRuleTopMenu.ChildNodes
-            sh = ""
-            rt = ""
+            objId = ""
+            title = ""
             rdsc = ""
-            rtId = ""
+            panelPara = ""
             If i < count Then
-                sh = lstSh.GetValue(i).ToString
-                rt = lstRt.GetValue(i).ToString
+                objId = lstObjId.GetValue(i).ToString
+                title = lstTitle.GetValue(i).ToString
                 rdsc = lstDsc.GetValue(i).ToString
-                rtId = "1"
+                panelPara = "1"
             End If
             With menuNode
-                .SetAttribute("title", rt)
-                .SetAttribute("obj_id", sh)
+                .SetAttribute("title", title)
+                .SetAttribute("obj_id", objId)
                 .SetAttribute("description", rdsc)
-                .SetAttribute("dynamicPanelPara", rtId)
+                .SetAttribute("dynamicPanelPara", panelPara)
             End With
             i += 1
         Next
@@ -204,26 +203,26 @@ Friend Class CustomUIState
             ' The expected form is names, then ",,", then full names, for example
             ' "a,b,,Alpha,Beta". That gives the ids Tmp_a and Tmp_b with the labels "Alph" and
             ' "Beta", and the full names as obj_name.
-            Dim tmps As Array = Split(strLists, ",,")
-            Dim lstName As Array = Split(tmps.GetValue(0).ToString, ",")
-            Dim lstFullName As Array = Split(tmps.GetValue(1).ToString, ",")
+            Dim parts As Array = Split(strLists, ",,")
+            Dim lstName As Array = Split(parts.GetValue(0).ToString, ",")
+            Dim lstFullName As Array = Split(parts.GetValue(1).ToString, ",")
             ' When ",," appears more than once, only the first one separates the names from the
             ' full names.
-            If tmps.Length > 2 Then
+            If parts.Length > 2 Then
                 Dim idx As Integer = strLists.IndexOf(",,")
                 lstName = Split(strLists.Substring(0, idx), ",")
                 lstFullName = Split(strLists.Substring(idx + 2), ",")
             End If
             Dim i As Integer = 0
-            For Each tmpName As String In lstName
+            For Each itemName As String In lstName
                 Dim oNode As XmlElement = m_oXml.CreateElement("menuElement")
                 parentNode.AppendChild(oNode)
-                Dim tmpCursor As String = prefix & tmpName
+                Dim itemId As String = prefix & itemName
                 With oNode
-                    .SetAttribute("id", tmpCursor)
+                    .SetAttribute("id", itemId)
                     ' There must be a full name for every name, or the index throws.
                     .SetAttribute("label", Left(lstFullName(i), 4))
-                    .SetAttribute("obj_id", tmpName)
+                    .SetAttribute("obj_id", itemName)
                     .SetAttribute("obj_name", lstFullName(i))
                     .SetAttribute("onAction", onAction)
                     ' Only the first recent item gets an image callback.
@@ -232,10 +231,10 @@ Friend Class CustomUIState
                 i += 1
                 ' Removing before adding lets a repeated name replace the cached node, because
                 ' Dictionary.Add throws on a duplicate key.
-                If m_hMenu.ContainsKey(tmpCursor) Then
-                    m_hMenu.Remove(tmpCursor)
+                If m_hMenu.ContainsKey(itemId) Then
+                    m_hMenu.Remove(itemId)
                 End If
-                m_hMenu.Add(tmpCursor, oNode)
+                m_hMenu.Add(itemId, oNode)
             Next
         End If
 
@@ -278,10 +277,8 @@ Friend Class CustomUIState
 
     Friend Shared Property Label(ByVal Id As CESEnum_MenuPara) As String
         Get
-            Dim sRet As String
             Dim sId As String = "Menu_" & Id
-            sRet = Label(sId)
-            Label = sRet
+            Label = Label(sId)
         End Get
         Set(value As String)
             Dim sId As String = "Menu_" & Id
@@ -296,8 +293,7 @@ Friend Class CustomUIState
     Friend Shared Property Visible(ByVal Id As CESEnum_TopMenu) As Boolean
         Get
             Dim sId As String = "TopMenu_" & Id
-            Dim bRet As Boolean = Visible(sId)
-            Visible = bRet
+            Visible = Visible(sId)
         End Get
         Set(value As Boolean)
             Dim sId As String = "TopMenu_" & Id
@@ -307,10 +303,8 @@ Friend Class CustomUIState
 
     Friend Shared Property Visible(ByVal Id As CESEnum_MenuPara) As Boolean
         Get
-            Dim sRet As Boolean
             Dim sId As String = "Menu_" & Id
-            sRet = Visible(sId)
-            Visible = sRet
+            Visible = Visible(sId)
         End Get
         Set(value As Boolean)
             Dim sId As String = "Menu_" & Id
@@ -498,8 +492,7 @@ Friend Class CustomUIState
     Friend Shared Property Security As Boolean
         Get
             ' The stored flag is kept for every book type but only reported for case books.
-            Dim vRet As Boolean = Not m_oBookState.NotCaseBook AndAlso m_oBookState.Security
-            Security = vRet
+            Security = Not m_oBookState.NotCaseBook AndAlso m_oBookState.Security
         End Get
         Set(value As Boolean)
             m_oBookState.Security = value

@@ -34,27 +34,27 @@ Friend Class ExcelAddin
                 oldreg.DeleteValue(addin)
             End If
 
-            Dim DelesubKey As Integer = 0
+            Dim hOptionsKey As Integer = 0
             Dim retval As Integer
-            retval = NativeMethods.RegOpenKeyEx(NativeMethods.HKEY_CURRENT_USER, XlConst.OfficeKey + modAddin.m_oXl.Version + XlConst.Options, 0, &H20007, DelesubKey)
+            retval = NativeMethods.RegOpenKeyEx(NativeMethods.HKEY_CURRENT_USER, XlConst.OfficeKey + modAddin.m_oXl.Version + XlConst.Options, 0, &H20007, hOptionsKey)
             ' Zero is success; any other code skips all deletions under the Options key.
             If retval = 0 Then
-                Dim Names As String() = GetValueNames(DelesubKey)
+                Dim Names As String() = GetValueNames(hOptionsKey)
                 If Names IsNot Nothing Then
                     For Each Value As String In Names
                         ' Removes every value whose name ends with either suffix, so entries
                         ' left under other paths are removed as well.
                         If Value.ToLower.EndsWith(ESBasic.Consts.GetStringConst("XLL_extension")) OrElse Value.ToLower.EndsWith(xlEvent.ToLower) Then
-                            NativeMethods.RegDeleteValue(DelesubKey, Value)
+                            NativeMethods.RegDeleteValue(hOptionsKey, Value)
                         End If
                     Next
                 End If
 
                 ' The exact names are removed too; the return codes are ignored, so a value
                 ' that is already gone does nothing.
-                NativeMethods.RegDeleteValue(DelesubKey, addin)
-                NativeMethods.RegDeleteValue(DelesubKey, xlEvent)
-                NativeMethods.RegCloseKey(DelesubKey)
+                NativeMethods.RegDeleteValue(hOptionsKey, addin)
+                NativeMethods.RegDeleteValue(hOptionsKey, xlEvent)
+                NativeMethods.RegCloseKey(hOptionsKey)
             End If
         Catch ex As Exception
         Finally
@@ -69,8 +69,8 @@ Friend Class ExcelAddin
             ' adds them around the path.
             oldreg = regkey.OpenSubKey(ESBasic.Consts.GetStringConst("EXL_OPEN_KEY") & XlConst.OfficeKey + modAddin.m_oXl.Version + ESBasic.Consts.GetStringConst("EXL_OPEN_ENCLOSE"), True)
             If oldreg IsNot Nothing Then
-                Dim value As String() = oldreg.GetValueNames
-                For Each name As String In value
+                Dim valueNames As String() = oldreg.GetValueNames
+                For Each name As String In valueNames
                     If oldreg.GetValue(name).Equals(ESBasic.Consts.GetStringConst("double_quotation") + addin + ESBasic.Consts.GetStringConst("double_quotation")) Then
                         oldreg.DeleteValue(name)
                         ' Only the first value pointing at the add-in is removed.
@@ -134,12 +134,12 @@ Friend Class ExcelAddin
 
     Friend Shared Sub setAppInfo()
         ' Only the major version counts, e.g. "16.0" gives 16.
-        Dim er As Integer = getVersionNumber(CType(modAddin.m_oXl, VBA._Application).Version)
-        modAddin.g_bRibbonX = (er >= 12)
-        modAddin.g_bEqualOrGreaterExcel2007 = (er >= 12)
-        modAddin.g_bEqualOrGreaterExcel2010 = (er >= 13)
-        modAddin.g_bEqualOrGreaterExcel2013 = (er >= 15)
-        modAddin.g_bEqualOrGreaterExcel2016 = (er >= 16)
+        Dim iVersion As Integer = getVersionNumber(CType(modAddin.m_oXl, VBA._Application).Version)
+        modAddin.g_bRibbonX = (iVersion >= 12)
+        modAddin.g_bEqualOrGreaterExcel2007 = (iVersion >= 12)
+        modAddin.g_bEqualOrGreaterExcel2010 = (iVersion >= 13)
+        modAddin.g_bEqualOrGreaterExcel2013 = (iVersion >= 15)
+        modAddin.g_bEqualOrGreaterExcel2016 = (iVersion >= 16)
 
         Dim fn As String = System.Diagnostics.Process.GetCurrentProcess.MainModule.FileName.ToLower
         ' WPS is recognised only by the ending of the host process file name.
@@ -148,12 +148,12 @@ Friend Class ExcelAddin
 
 
     Private Shared Function getVersionNumber(ByVal versionStr As String) As Integer
-        Dim esr As String = versionStr
+        Dim sVersion As String = versionStr
         ' A dot at position 0 is left in place, and CInt then throws on the string.
-        If (esr.IndexOf(ESBasic.Consts.GetStringConst("dot")) > 0) Then
-            esr = esr.Substring(0, esr.IndexOf(ESBasic.Consts.GetStringConst("dot")))
+        If (sVersion.IndexOf(ESBasic.Consts.GetStringConst("dot")) > 0) Then
+            sVersion = sVersion.Substring(0, sVersion.IndexOf(ESBasic.Consts.GetStringConst("dot")))
         End If
-        Return CInt(esr)
+        Return CInt(sVersion)
     End Function
 
     ''' <summary>
@@ -226,17 +226,17 @@ Friend Class ExcelAddin
     End Sub
 
     Friend Shared Sub dealExlMenu()
-        Dim notcase As Boolean, st As Boolean
+        Dim notcase As Boolean, bSecurity As Boolean
         notcase = CustomUIState.NotCaseBook
         ' Sheet-structure commands follow the NotCaseBook state only.
         modAddin.dealExlMenu(notcase, CESEnum_ExlMenu.DeleteSheet, CESEnum_ExlMenu.insertSheet, CESEnum_ExlMenu.renameSheet, CESEnum_ExlMenu.moveSheet, CESEnum_ExlMenu.Cut, CESEnum_ExlMenu.Top_InsertSheet, CESEnum_ExlMenu.hideSheet, CESEnum_ExlMenu.unHideSheet)
 
-        st = CustomUIState.Security
-        modAddin.EnableExlTool(Not st, ESBasic.Consts.GetStringConst("Menu_Hide"), ESBasic.Consts.GetStringConst("Menu_Display"), ESBasic.Consts.GetStringConst("Menu_paste_link"), ESBasic.Consts.GetStringConst("Menu_paste_picture"))
+        bSecurity = CustomUIState.Security
+        modAddin.EnableExlTool(Not bSecurity, ESBasic.Consts.GetStringConst("Menu_Hide"), ESBasic.Consts.GetStringConst("Menu_Display"), ESBasic.Consts.GetStringConst("Menu_paste_link"), ESBasic.Consts.GetStringConst("Menu_paste_picture"))
 
         ' Protection, macro and VBA commands are available only when security is off.
-        modAddin.dealExlMenu(Not st, CESEnum_ExlMenu.protectMenu, CESEnum_ExlMenu.ExlVba, CESEnum_ExlMenu.canEdit, CESEnum_ExlMenu.protectSheet, CESEnum_ExlMenu.protectWorkBook, CESEnum_ExlMenu.ShareWorkBook, CESEnum_ExlMenu.Macro, CESEnum_ExlMenu.REC, CESEnum_ExlMenu.Safety, CESEnum_ExlMenu.VBAEditor, CESEnum_ExlMenu.viewCode)
-        modAddin.m_oXl.CommandBars.DisableCustomize = st
+        modAddin.dealExlMenu(Not bSecurity, CESEnum_ExlMenu.protectMenu, CESEnum_ExlMenu.ExlVba, CESEnum_ExlMenu.canEdit, CESEnum_ExlMenu.protectSheet, CESEnum_ExlMenu.protectWorkBook, CESEnum_ExlMenu.ShareWorkBook, CESEnum_ExlMenu.Macro, CESEnum_ExlMenu.REC, CESEnum_ExlMenu.Safety, CESEnum_ExlMenu.VBAEditor, CESEnum_ExlMenu.viewCode)
+        modAddin.m_oXl.CommandBars.DisableCustomize = bSecurity
     End Sub
 
     ''' <summary>
@@ -247,7 +247,7 @@ Friend Class ExcelAddin
         Dim mydoc As System.Xml.XmlDocument = New System.Xml.XmlDocument
         Dim root As System.Xml.XmlElement
         Dim ShpType As Integer = 0 '0' for pic     1 picture     2 OLE
-        Dim shp As Integer
+        Dim shpId As Integer
         If picHash Is Nothing Then picHash = New Hashtable
         root = mydoc.CreateElement(ESBasic.Consts.GetStringConst("shapes"))
         mydoc.AppendChild(root)
@@ -263,17 +263,16 @@ Friend Class ExcelAddin
                 End If
             End If
             If (shtmp.Shapes.Count > 0) Then
-                For Each objects As VBA.Shape In shtmp.Shapes
+                For Each sp As VBA.Shape In shtmp.Shapes
                     ' Comments and form controls are left out.
-                    If (objects.Type <> Microsoft.Office.Core.MsoShapeType.msoComment) AndAlso (objects.Type <> Microsoft.Office.Core.MsoShapeType.msoFormControl) Then
-                        ShpType = IIf(objects.Type = Microsoft.Office.Core.MsoShapeType.msoOLEControlObject, 2, 0)
-                        shp = objects.ID
-                        picHash.Add(shp, objects)
+                    If (sp.Type <> Microsoft.Office.Core.MsoShapeType.msoComment) AndAlso (sp.Type <> Microsoft.Office.Core.MsoShapeType.msoFormControl) Then
+                        ShpType = IIf(sp.Type = Microsoft.Office.Core.MsoShapeType.msoOLEControlObject, 2, 0)
+                        shpId = sp.ID
+                        picHash.Add(shpId, sp)
                         Dim xmlEl As System.Xml.XmlElement
                         xmlEl = root.OwnerDocument.CreateElement(ESBasic.Consts.GetStringConst("shape"))
-                        xmlEl.InnerText = objects.Name
+                        xmlEl.InnerText = sp.Name
                         root.AppendChild(xmlEl)
-                        Dim sp As VBA.Shape = objects
                         xmlEl.SetAttribute(ESBasic.Consts.GetStringConst("attri_sheet"), CStr(shtmp.Index))
                         xmlEl.SetAttribute(ESBasic.Consts.GetStringConst("attri_row"), CStr(sp.TopLeftCell.Row))
                         xmlEl.SetAttribute(ESBasic.Consts.GetStringConst("attri_column"), CStr(sp.TopLeftCell.Column))
@@ -292,7 +291,7 @@ Friend Class ExcelAddin
                             ' instead.
                             xmlEl.SetAttribute(ESBasic.Consts.GetStringConst("attri_ZOrder"), CStr(1))
                         End Try
-                        xmlEl.SetAttribute(ESBasic.Consts.GetStringConst("attri_id"), CStr(shp))
+                        xmlEl.SetAttribute(ESBasic.Consts.GetStringConst("attri_id"), CStr(shpId))
                         xmlEl.SetAttribute(ESBasic.Consts.GetStringConst("attri_type"), CStr(ShpType))
                     End If
                 Next

@@ -65,7 +65,7 @@ Module modSafeSendKey
     ''' SendWait returns after the keys are processed, while Send returns at once.
     ''' </summary>
     Public Sub MySendKeys(ByVal keysType As Enum_SendKeysType, ByVal keys As String, Optional ByVal wait As Object = Nothing)
-        If CBool(wait IsNot Nothing AndAlso CBool(wait)) Then
+        If wait IsNot Nothing AndAlso CBool(wait) Then
             System.Windows.Forms.SendKeys.SendWait(keys)
         Else
             System.Windows.Forms.SendKeys.Send(keys)

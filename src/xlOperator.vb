@@ -31,7 +31,7 @@ Public Class xlOperator
         Try
             Dim oBar As Microsoft.Office.Core.CommandBar = m_oXl.CommandBars("Cell")
             For Each oNode As System.Xml.XmlElement In oMenu.ChildNodes
-                Dim oBtn As Microsoft.Office.Core.CommandBarButton = oBar.Controls.Add(Type:=1, Temporary:=True)
+                Dim oBtn As Microsoft.Office.Core.CommandBarButton = oBar.Controls.Add(Type:=Microsoft.Office.Core.MsoControlType.msoControlButton, Temporary:=True)
                 oBtn.Caption = CustomUIState.Label(oNode.GetAttribute("id"))
                 oBtn.FaceId = CustomUIState.faceId(CInt(oNode.GetAttribute("actValue")))
                 oBtn.Tag = oNode.GetAttribute("id")
