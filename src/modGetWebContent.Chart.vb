@@ -341,20 +341,20 @@ Partial Module modGetWebContent
 
         ' The node is appended before its attributes are read, so a failed property read below
         ' still leaves a partial border element.
-        oNode = moXML.CreateElement(_modeESFullDocument_51)
+        oNode = moXML.CreateElement(_modeESFullDocument)
         ParentNode.AppendChild(oNode)
 
         On Error Resume Next
 
         With thisBorder
-            oNode.SetAttribute(_linestyle_52, CInt(.LineStyle).ToString())
-            oNode.SetAttribute(_weight_53, .Weight.ToString())
+            oNode.SetAttribute(_linestyle, CInt(.LineStyle).ToString())
+            oNode.SetAttribute(_weight, .Weight.ToString())
             sHtmlColor = getHTMLColor(.Color)
             ' White is left out, so a missing color attribute covers both white and an unreadable
             ' colour; oldcolor keeps the raw Excel value next to the HTML form.
             If sHtmlColor <> "#ffffff" Then
-                oNode.SetAttribute(_color_54, sHtmlColor)
-                oNode.SetAttribute(_oldcolor_55, CStr(.Color))
+                oNode.SetAttribute(_color, sHtmlColor)
+                oNode.SetAttribute(_oldcolor, CStr(.Color))
             End If
         End With
     End Sub
@@ -382,57 +382,57 @@ Partial Module modGetWebContent
 
         oThisChart = chartObj.Chart()
         With chartNode
-            .SetAttribute(_width_38, CStr(chartObj.Width))
-            .SetAttribute(_height_39, CStr(chartObj.Height))
-            .SetAttribute(_top_40, CStr(chartObj.Top))
-            .SetAttribute(_left_41, CStr(chartObj.Left))
+            .SetAttribute(_width, CStr(chartObj.Width))
+            .SetAttribute(_height, CStr(chartObj.Height))
+            .SetAttribute(_top, CStr(chartObj.Top))
+            .SetAttribute(_left, CStr(chartObj.Left))
             Call f_getChart_Chart2Xml(oThisChart, chartNode)
             Call f_GetChart_Border2Xml(chartObj.Border, chartNode)
             ' The attribute is written only when true, so its absence means square corners.
-            If chartObj.RoundedCorners Then .SetAttribute(_roundCorner_44, CStr(1))
+            If chartObj.RoundedCorners Then .SetAttribute(_roundCorner, CStr(1))
 
             sHtmlColor = getHTMLColor(chartObj.Chart.ChartArea.Format.Fill.ForeColor.RGB)
             ' White backgrounds are not written, the same as for border colours.
-            If sHtmlColor <> "#ffffff" Then .SetAttribute(_areabackcolor_45, sHtmlColor)
+            If sHtmlColor <> "#ffffff" Then .SetAttribute(_areabackcolor, sHtmlColor)
             sHtmlColor = getHTMLColor(chartObj.Chart.PlotArea.Format.Fill.ForeColor.RGB)
-            If sHtmlColor <> "#ffffff" Then .SetAttribute(_plotareabackcolor_46, sHtmlColor)
+            If sHtmlColor <> "#ffffff" Then .SetAttribute(_plotareabackcolor, sHtmlColor)
             '------------------Get Series Info-----------------------
-            oSeriesColl = moXML.CreateElement(_series_47)
+            oSeriesColl = moXML.CreateElement(_series)
             .AppendChild(oSeriesColl)
             iSeriesCount = oThisChart.SeriesCollection.Count
             ' Series are numbered from 1 in the Excel series collection.
             For i = 1 To iSeriesCount
                 oSeries = oThisChart.SeriesCollection(i)
-                oSeriesNode = moXML.CreateElement(_oneseries_48)
+                oSeriesNode = moXML.CreateElement(_oneseries)
                 oSeriesColl.AppendChild(oSeriesNode)
                 ' The series must be appended and filled before its datalabels child is read
                 ' below.
                 f_GetChart_Series2Xml(oSeries, oSeriesNode, sBk, errMsg)
 
                 ')Get the Biggest [datelabel] height
-                dataLabel = oSeriesNode.SelectSingleNode(_datalabels_86)
+                dataLabel = oSeriesNode.SelectSingleNode(_datalabels)
                 If Not dataLabel Is Nothing Then
                     ' Keeps the larger of left minus right and top minus bottom across all series.
                     ' Example: left 40, right 12 gives 28; top 30, bottom 22 gives 8; 28 is kept.
                     ' The Integer assignment rounds the Double difference.
-                    tmpHeight = CDbl(dataLabel.GetAttribute(_left_11)) - CDbl(dataLabel.GetAttribute(_right_12))
+                    tmpHeight = CDbl(dataLabel.GetAttribute(_left)) - CDbl(dataLabel.GetAttribute(_right))
                     If tmpHeight > tmpMaxDataLabelHeight Then tmpMaxDataLabelHeight = tmpHeight
                     ' A missing attribute makes CDbl fail; the assignment is then skipped and
                     ' tmpHeight keeps its previous value.
-                    tmpHeight = CDbl(dataLabel.GetAttribute(_top_10)) - CDbl(dataLabel.GetAttribute(_bottom_13))
+                    tmpHeight = CDbl(dataLabel.GetAttribute(_top)) - CDbl(dataLabel.GetAttribute(_bottom))
                     If tmpHeight > tmpMaxDataLabelHeight Then tmpMaxDataLabelHeight = tmpHeight
                 End If
             Next i
             ' Written only when some positive height was found; zero or negative differences, or
             ' no data labels at all, leave the attribute off.
-            If tmpMaxDataLabelHeight > 0 Then chartNode.SetAttribute(_datalabelheight_91, CStr(tmpMaxDataLabelHeight))
+            If tmpMaxDataLabelHeight > 0 Then chartNode.SetAttribute(_datalabelheight, CStr(tmpMaxDataLabelHeight))
             '------------------Get Axes Info-------------------------
-            oAxesNode = moXML.CreateElement(_axes_49)
+            oAxesNode = moXML.CreateElement(_axes)
             .AppendChild(oAxesNode)
             ' Only the primary axis group is exported, so secondary axes do not appear.
             Call f_GetChart_Axes2Xml(oThisChart.Axes(, Excel.XlAxisGroup.xlPrimary), oAxesNode)
             '------------------Get Option Info-----------------------
-            oOptionNode = moXML.CreateElement(_Option_50)
+            oOptionNode = moXML.CreateElement(_Option)
             .AppendChild(oOptionNode)
             Call f_GetChart_GetOption(oThisChart, oOptionNode)
 
@@ -449,9 +449,9 @@ Partial Module modGetWebContent
 
         If thisChart.HasTitle = False Then Exit Sub
 
-        oTextNode = moXML.CreateElement(_title_45)
+        oTextNode = moXML.CreateElement(_title)
         ParentNode.AppendChild(oTextNode)
-        oTextNode.SetAttribute(_caption_46, thisChart.ChartTitle.Caption)
+        oTextNode.SetAttribute(_caption, thisChart.ChartTitle.Caption)
         Call f_GetChart_TextAreaProp(thisChart.ChartTitle, oTextNode)
     End Sub
 End Module
