@@ -79,11 +79,11 @@ Partial Module modGetWebContent
                 oFmNode2.AppendChild(oFmNode3)
                 With oFmNode3
                     .SetAttribute(StringTable.GetString(19100), CStr(sheetId))
-                    .SetAttribute(StringTable.GetString(19108), CStr(_r1c1Value))
-                    ' _r1c1Value is module-level and only ever incremented here and in the
+                    .SetAttribute(StringTable.GetString(19108), CStr(_rangeCounter))
+                    ' _rangeCounter is module-level and only ever incremented here and in the
                     ' matching places. Each new Range node gets a distinct number across all cells
                     ' and both formulas.
-                    _r1c1Value = _r1c1Value + 1
+                    _rangeCounter = _rangeCounter + 1
                     .SetAttribute(StringTable.GetString(19114), CStr(r))
                     .SetAttribute(StringTable.GetString(19122), CStr(c1))
                     .SetAttribute(StringTable.GetString(19130), CStr(r))
@@ -129,8 +129,8 @@ Partial Module modGetWebContent
                     oFmNode2.AppendChild(oFmNode3)
                     With oFmNode3
                         .SetAttribute(StringTable.GetString(19260), CStr(sheetId))
-                        .SetAttribute(StringTable.GetString(19268), CStr(_r1c1Value))
-                        _r1c1Value = _r1c1Value + 1
+                        .SetAttribute(StringTable.GetString(19268), CStr(_rangeCounter))
+                        _rangeCounter = _rangeCounter + 1
                         .SetAttribute(StringTable.GetString(19274), CStr(r))
                         .SetAttribute(StringTable.GetString(19282), CStr(c1))
                         .SetAttribute(StringTable.GetString(19290), CStr(r))
@@ -167,8 +167,8 @@ Partial Module modGetWebContent
                 oFmNode2.AppendChild(oFmNode3)
                 With oFmNode3
                     .SetAttribute(StringTable.GetString(19456), CStr(sheetId))
-                    .SetAttribute(StringTable.GetString(19464), CStr(_r1c1Value))
-                    _r1c1Value = _r1c1Value + 1
+                    .SetAttribute(StringTable.GetString(19464), CStr(_rangeCounter))
+                    _rangeCounter = _rangeCounter + 1
                     .SetAttribute(StringTable.GetString(19470), CStr(r))
                     .SetAttribute(StringTable.GetString(19478), CStr(c1))
                     .SetAttribute(StringTable.GetString(19486), CStr(r))
@@ -204,8 +204,8 @@ Partial Module modGetWebContent
                     oFmNode2.AppendChild(oFmNode3)
                     With oFmNode3
                         .SetAttribute(StringTable.GetString(19616), CStr(sheetId))
-                        .SetAttribute(StringTable.GetString(19624), CStr(_r1c1Value))
-                        _r1c1Value = _r1c1Value + 1
+                        .SetAttribute(StringTable.GetString(19624), CStr(_rangeCounter))
+                        _rangeCounter = _rangeCounter + 1
                         .SetAttribute(StringTable.GetString(19630), CStr(r))
                         .SetAttribute(StringTable.GetString(19638), CStr(c1))
                         .SetAttribute(StringTable.GetString(19646), CStr(r))

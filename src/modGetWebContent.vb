@@ -10,7 +10,7 @@ Partial Module modGetWebContent
     Private moXML As Xml.XmlDocument = New XmlDocument()
     Private maChartType(3, 73) As Object
     Private _nodeCounter As Integer
-    Private _r1c1Value As Integer
+    Private _rangeCounter As Integer
     Const msFunc = "|ESF_NEWID|ESF_GETFLDVALUE|"
     Private msAttFont As String
     Private xlVersion As String
@@ -89,7 +89,7 @@ Partial Module modGetWebContent
         oOPts = moXML.CreateElement(gc_ELM_OPTIONS)
         wc.AppendChild(oOPts)
         _nodeCounter = 1
-        _r1c1Value = 1
+        _rangeCounter = 1
         ' get Option Dislay Zero cho cac sheet
         f_GetOptions(oOPts)
         If Not String.IsNullOrEmpty(tabs) Then
